@@ -647,19 +647,19 @@ getwithpeekg:
 ' statement, so temp or getvalue keeps whatever it held before.
 prograisedexeception:
         procerror(curprog)
-        If lasterrorproc = 3 Then Err.Raise(Err.Number)
+        If progdata.lasterrorproc = 3 Then Err.Raise(Err.Number)
         Resume Next
     End Function
     Public Sub procerror(ByVal curprog As progdef)
 
         ' The code position recorded here is the one after the failing token was read.
-        lasterrorcodepos = curprog.codepos
-        lasterrorflag = 1
-        lasterrormsg = Err.Description
-        lasterrornum = Err.Number
+        progdata.lasterrorcodepos = curprog.codepos
+        progdata.lasterrorflag = 1
+        progdata.lasterrormsg = Err.Description
+        progdata.lasterrornum = Err.Number
 
         ' When lasterrorproc is 2, the error is also written to the program's console.
-        If lasterrorproc = 2 Then
+        If progdata.lasterrorproc = 2 Then
             ConsoleWrite(curprog, "Exception!!! " + Err.Description + vbCrLf)
         End If
     End Sub

@@ -219,8 +219,8 @@ ByVal oProc As ProcessInfo _
         Return (getdir(Application.ExecutablePath))
     End Function
     ''' <summary>
-    ''' Returns everything up to and including the last "\", e.g. "C:\a\b.txt" gives "C:\a\".
-    ''' Returns "" when there is no backslash.
+    ''' Returns everything up to and including the last "\" or "/", e.g. "C:\a\b.txt" gives "C:\a\".
+    ''' Returns "" when there is no separator.
     ''' </summary>
     Public Function getdir(ByVal dat As String) As String
         Dim z As Int32
@@ -229,7 +229,7 @@ ByVal oProc As ProcessInfo _
         On Error GoTo errexit
         For i = z To 1 Step -1
             ch = Mid(dat, i, 1)
-            If ch = "\" Then
+            If ch = "\" Or ch = "/" Then
                 Return (Mid(dat, 1, i))
             End If
         Next
@@ -591,7 +591,7 @@ Begin:
         On Error GoTo errexit
         For i = z To 1 Step -1
             ch = Mid(dat, i, 1)
-            If ch = "\" Then
+            If ch = "\" Or ch = "/" Then
                 Return (Mid(dat, i + 1))
             End If
         Next
