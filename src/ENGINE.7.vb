@@ -509,7 +509,7 @@ parseintlookup:
                 Dim x0 As Integer = runbeginswith(curprog)
                 ans = x0.ToString
             Case &H66  ' EndsWith
-                Dim x0 As Integer = runbeginswith(curprog)
+                Dim x0 As Integer = runendswith(curprog)
                 ans = x0.ToString
             Case &H68  ' parse value
                 ans = runparsevalue(curprog)

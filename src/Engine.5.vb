@@ -318,14 +318,14 @@ notmet:
                 If newvalue < operand1 Then GoTo getnext
             End If
             newpos = curprog.getcodeinc
-            If newvalue < operand1 Then prog.codepos = newpos : Exit Sub
+            If newvalue < operand1 Then curprog.codepos = newpos : Exit Sub
         Else
             If mode <> 1 Then
                 newvalue += operand2
                 If newvalue > operand1 Then GoTo getnext
             End If
             newpos = curprog.getcodeinc
-            If newvalue > operand1 Then prog.codepos = newpos : Exit Sub
+            If newvalue > operand1 Then curprog.codepos = newpos : Exit Sub
         End If
         ' An overshooting value is never stored. With start 1, limit 3 and step 1, the body sees
         ' 1, 2 and 3, then 4 exceeds the limit and the variable stays 3.
@@ -333,7 +333,7 @@ notmet:
         Exit Sub
 getnext:
         newpos = curprog.getcodeinc
-        prog.codepos = newpos
+        curprog.codepos = newpos
     End Sub
 
     Public Sub runfor(ByVal curprog As progdef)

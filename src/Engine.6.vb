@@ -456,7 +456,7 @@ handshift1:
                 temp1 = tempint.ToString
                 GoTo runpr1
             Case 102
-                tempint = runbeginswith(curprog)
+                tempint = runendswith(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
             Case 104

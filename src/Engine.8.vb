@@ -456,8 +456,8 @@ functions:
                 Case Tokens.beginswith 'beginswith
                     buf1 = runbeginswith(curprog)
                     GoTo evalop
-                Case Tokens.endswith 'beginswith
-                    buf1 = runbeginswith(curprog)
+                Case Tokens.endswith 'endswith
+                    buf1 = runendswith(curprog)
                     GoTo evalop
                 Case Tokens.parse 'parsevalue
                     buf1 = runparsevalue(curprog)
