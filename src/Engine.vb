@@ -112,6 +112,34 @@ Partial Module Engine
 
         ZeusWindowState = 1
 
+        resetform()
+        If defpath = "" Then
+            defpath = apppath()
+        End If
+
+        EngineRunning = 1
+        GASlice = 50
+        ' Under rname "ZeusNV" messages are pumped after every instruction; runsetpriority keeps
+        ' this.
+        If rname = "ZeusNV" Then
+            GASlice = 1
+        End If
+
+        runmain(curprog, 1)
+
+        ' Runs after runmain returns for any reason: END, a stop request, an exception or an
+        ' unhandled opcode.
+        CleanResources()
+
+        EngineRunning = 0
+
+    End Sub
+
+    ''' <summary>
+    ''' No operands. Clears the drawing form's controls, images and polygons and restores its
+    ''' settings; startmain runs it, and so does the new-form window statement (553).
+    ''' </summary>
+    Public Sub resetform()
         ZWinForm.Controls.Clear()
         ' Each control array is rebuilt with slots 0 to 10, dropping controls from the previous
         ' run.
@@ -133,26 +161,6 @@ Partial Module Engine
         ZWinForm.cls()
         ZWinForm.Reset()
         ZWinForm.Invalidate()
-        If defpath = "" Then
-            defpath = apppath()
-        End If
-
-        EngineRunning = 1
-        GASlice = 50
-        ' Under rname "ZeusNV" messages are pumped after every instruction; runsetpriority keeps
-        ' this.
-        If rname = "ZeusNV" Then
-            GASlice = 1
-        End If
-
-        runmain(curprog, 1)
-
-        ' Runs after runmain returns for any reason: END, a stop request, an exception or an
-        ' unhandled opcode.
-        CleanResources()
-
-        EngineRunning = 0
-
     End Sub
 
     ''' <summary>
