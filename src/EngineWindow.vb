@@ -74,7 +74,6 @@ Partial Module Engine
                 Dim style As Integer = getvalue(curprog, 0)
                 ZWinForm.curfont = New Drawing.Font(s, size, CType(style, FontStyle), GraphicsUnit.Pixel)
             Case 560 To 564, 584 To 588
-                i = -1
                 If op >= 584 Then i = getvalue(curprog, 0)
                 x = getvalue(curprog, 0)
                 y = getvalue(curprog, 0)
