@@ -872,15 +872,14 @@ procerror:
                     If (tlen = 0) Then
                         Return ""
                     End If
-                    ' ReDim with tlen allocates tlen + 1 elements. The loop below stops at Length
-                    ' - 2 so only the tlen file bytes are used. For a 10 byte file that is indexes
-                    ' 0 to 9 of 11.
+                    ' ReDim with tlen allocates tlen + 1 elements. Read returns how many bytes were
+                    ' left from the current position, and only those are used.
                     ReDim tbyte(tlen)
                     Try
                         tbytesread = FileIO(tportnumber).BR.Read(tbyte, 0, tlen).ToString
                         rstr = ""
                         tstrBuild = New System.Text.StringBuilder
-                        For i = 0 To tbyte.Length - 2
+                        For i = 0 To tbytesread - 1
                             ' Chr maps values above 127 through the system ANSI code page, so the
                             ' string holds one char per byte but not always the same numeric code.
                             tstrBuild.Append(Chr(tbyte(i)))

@@ -82,7 +82,8 @@ Partial Module Engine
                         End Try
                     Case 7  'open RW file in append mode
                         Try
-                            FileIO(streamid).ST = System.IO.File.Open(str1, System.IO.FileMode.Append)
+                            FileIO(streamid).ST = System.IO.File.Open(str1, System.IO.FileMode.OpenOrCreate)
+                            FileIO(streamid).ST.Seek(0, SeekOrigin.End)
                             FileIO(streamid).BR = New BinaryReader(FileIO(streamid).ST)
                             FileIO(streamid).BW = New BinaryWriter(FileIO(streamid).ST)
                             FileIO(streamid).Status = 3
@@ -194,6 +195,7 @@ Partial Module Engine
                 If FileIO(streamid).Status = 0 Then Exit Select
                 If FileIO(streamid).Status = 1 Then
                     FileIO(streamid).SR.BaseStream.Seek(loc, SeekOrigin.Begin)
+                    FileIO(streamid).SR.DiscardBufferedData()
                 End If
                 If FileIO(streamid).Status = 2 Then
                     FileIO(streamid).SW.BaseStream.Seek(loc, SeekOrigin.Begin)

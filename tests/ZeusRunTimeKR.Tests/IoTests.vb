@@ -106,4 +106,49 @@ Public Class IoTests
                  End Sub)
     End Sub
 
+    ''' <summary>
+    ''' Runs code with the file given as string 0, after writing text to it; deletes it after.
+    ''' </summary>
+    Private Shared Function RunOnFile(ByVal text As String, ByVal code() As Integer) As String
+        Dim target As String = Path.Combine(Path.GetTempPath(), "zeus_io_stream.txt")
+        File.WriteAllText(target, text)
+        Try
+            Return RunProgram(code, {target, "D"})
+        Finally
+            File.Delete(target)
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub SeekOnTextStreamIsSeenByNextReadLine()
+        Assert.Equal("alpha" & vbCrLf & "alpha" & vbCrLf, RunOnFile("alpha" & vbLf & "beta 2" & vbLf, {
+            160, 620, 1, 5, 0, 0, 0, 0,           ' fopen #1, file, read
+            23, 159, 623, 1, 0, 35,               ' print freadline(#1)
+            160, 626, 1, 11, 0, 0, 0,             ' fseek #1, 0
+            23, 159, 623, 1, 0, 35,               ' print freadline(#1)
+            160, 621, 1,                          ' fclose #1
+            0}))                                  ' end
+    End Sub
+
+    <Fact>
+    Public Sub AppendModeOpensReadWriteAtTheEnd()
+        Assert.Equal("ABCD" & vbCrLf, RunOnFile("ABC", {
+            160, 620, 1, 5, 0, 0, 0, 7,           ' fopen #1, file, read-write append
+            160, 628, 1, 5, 1, 0, 0,              ' fwriteb #1, "D"
+            160, 626, 1, 11, 0, 0, 0,             ' fseek #1, 0
+            23, 159, 635, 1, 0, 35,               ' print the rest of #1
+            160, 621, 1,                          ' fclose #1
+            0}))                                  ' end
+    End Sub
+
+    <Fact>
+    Public Sub RestOfBinaryStreamAfterReadHasNoPadding()
+        Assert.Equal("BC" & vbCrLf, RunOnFile("ABC", {
+            160, 620, 1, 5, 0, 0, 0, 5,           ' fopen #1, file, read-write
+            1, 0, 160, 627, 1, 0, 0,              ' v0 = fread(#1)
+            23, 159, 635, 1, 0, 35,               ' print the rest of #1
+            160, 621, 1,                          ' fclose #1
+            0}))                                  ' end
+    End Sub
+
 End Class
