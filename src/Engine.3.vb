@@ -480,6 +480,8 @@ Partial Module Engine
         Dim errtype As Integer
         errtype = curprog.getcodeinc
         EngineObj.progdata.lasterrorproc = errtype
+        ' A new mode starts with no pending error, so only errors raised after it jump.
+        EngineObj.progdata.lasterrorflag = 0
         ' Only error type 1 carries a goto target operand. Other types read nothing more.
         If errtype = 1 Then
             EngineObj.progdata.lasterrorgoto = curprog.getcodeinc
@@ -673,8 +675,8 @@ Partial Module Engine
         tint = InStr(tint, ss, st, CompareMethod.Binary)
         If tint = 0 Then Return ""
         tint = tint + st.Length
-        ' A value beginning at the final character or beyond gives "".
-        If tint >= ss.Length Then Return ""
+        ' A value beginning past the final character gives "".
+        If tint > ss.Length Then Return ""
         ' A first character that is one of the delimiters means an empty value.
         If InStr(sourcestarter, Mid$(ss, tint, 1), CompareMethod.Binary) > 0 Then Return ""
         word = ""

@@ -36,6 +36,15 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub ParseValueTakesOneCharacterValueAtTheEnd()
+        Dim code() As Integer = {
+            23, 41, 104, 5, 0, 0, 0, 11, 1, 0, 0, 5, 1, 0, 0, 5, 2, 0, 0, 0, 35, ' print ParseValue("a=1&z=9", 1, "z=", "&")
+            23, 41, 104, 5, 3, 0, 0, 11, 1, 0, 0, 5, 1, 0, 0, 5, 2, 0, 0, 0, 35, ' print ParseValue("a=1&z=", 1, "z=", "&")
+            0}                                                                    ' end
+        Assert.Equal("9" & vbCrLf & vbCrLf, RunProgram(code, {"a=1&z=9", "z=", "&", "a=1&z="}))
+    End Sub
+
+    <Fact>
     Public Sub EndsWithIsTestedAtTheEndInEveryEvaluator()
         Dim code() As Integer = {
             23, 41, 102, 5, 0, 0, 0, 5, 1, 0, 0, 0, 35,           ' print EndsWith("abc", "c")

@@ -94,16 +94,25 @@ Public Class IoTests
             23, 5, 1, 0, 35,                      ' 18: print "handled"
             31, 2,                                ' onerror report (the default)
             0}                                    ' end
-        ' The flag of an error reported by an earlier program stays set; clear it and the number.
-        OnWindow(Sub()
-                     EngineObj.progdata.lasterrorflag = 0
-                     EngineObj.progdata.lasterrornum = 0
-                 End Sub)
         Assert.Equal("handled" & vbCrLf, RunProgram(code, {"not reached", "handled"}))
         OnWindow(Sub()
                      Assert.Equal(6, EngineObj.progdata.lasterrornum)
                      Assert.Contains("overflow", EngineObj.progdata.lasterrormsg)
                  End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OldReportedErrorDoesNotJumpToNewHandler()
+        Dim code() As Integer = {
+            31, 2,                                ' 0: onerror report
+            1, 0, 11, 1, 0, 11, 0, 4, 0,          ' 2: v0 = 1 / 0, reported
+            31, 1, 20,                            ' 11: onerror goto 20
+            23, 5, 0, 0, 35,                      ' 14: print "went on"
+            0,                                    ' 19: end
+            23, 5, 1, 0, 35,                      ' 20: print "handled"
+            31, 2,                                ' onerror report
+            0}                                    ' end
+        Assert.EndsWith(vbCrLf & "went on" & vbCrLf, RunProgram(code, {"went on", "handled"}))
     End Sub
 
     ''' <summary>
