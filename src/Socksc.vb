@@ -20,6 +20,7 @@ Public Class Socksc
     ''' </summary>
     Public Sub Connect(ByVal host As String, ByVal port As Integer)
         listenSocket = Nothing
+        conn = Nothing
         Try
             Dim client As New TcpClient
             client.Connect(host, port)
@@ -91,9 +92,10 @@ Public Class Socksc
     End Sub
 
     ''' <summary>
-    ''' Sends text, one byte a char (AscW And 255).
+    ''' Sends text, one byte a char (AscW And 255); nothing with no connection.
     ''' </summary>
     Public Sub Output(ByVal text As String)
+        If conn Is Nothing Then Return
         Dim buf(text.Length - 1) As Byte
         For i As Integer = 0 To text.Length - 1
             buf(i) = AscW(text.Chars(i)) And 255

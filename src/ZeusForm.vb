@@ -744,7 +744,11 @@ Public Class ZeusForm
   Public Sub BlitScreen()
     tg.DrawImage(bm, 0, 0)
   End Sub
+  ''' <summary>
+  ''' Copies one area of the canvas to the same place on the screen.
+  ''' </summary>
   Public Sub BlitScreen(ByVal xpos As Integer, ByVal ypos As Integer, ByVal width As Integer, ByVal height As Integer)
+    tg.DrawImage(bm, xpos, ypos, New Drawing.Rectangle(xpos, ypos, width, height), GraphicsUnit.Pixel)
   End Sub
 
   Public Property FormPenColor() As Drawing.Color

@@ -73,9 +73,10 @@ Public Class SocketTests
     End Sub
 
     <Fact>
-    Public Sub ConnectToClosedPortSetsErrorThatClears()
+    Public Sub ConnectToClosedPortSetsErrorThatClearsAndOutputSendsNothing()
         Dim code() As Integer = {
             165, 660, 11, 1, 0, 0, 5, 0, 0, 0, 11, FreePort(), 0, 0, ' socket 1 connect to a closed port
+            165, 664, 11, 1, 0, 0, 5, 0, 0, 0,   ' socket 1 output, with no connection
             23, 165, 666, 11, 1, 0, 0, 0, 35,    ' print socketstate(1)
             23, 165, 665, 11, 1, 0, 0, 0, 35,    ' print socketerror(1)
             165, 669, 11, 1, 0, 0,               ' socket 1 clear error

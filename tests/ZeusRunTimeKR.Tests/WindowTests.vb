@@ -45,6 +45,24 @@ Public Class WindowTests
     End Sub
 
     <Fact>
+    Public Sub AreaUpdateReachesTheScreen()
+        RunProgram({
+            155, 567, 155, 552,                                                ' update on, cls
+            8, 11, 200, 0, 0,                                                  ' pause 200 ms: the window is painted white
+            155, 568,                                                          ' update off
+            155, 566, 11, 0, 0, 0, 11, 0, 0, 0, 11, 255, 0, 0,                 ' brush colour 0, 0, 255
+            155, 562, 11, 10, 0, 0, 11, 20, 0, 0, 11, 30, 0, 0, 11, 40, 0, 0,  ' fill rectangle 10, 20, 30 x 40
+            155, 580, 11, 10, 0, 0, 11, 20, 0, 0, 11, 30, 0, 0, 11, 40, 0, 0,  ' update that area
+            0})                                                                ' end
+        OnWindow(Sub()
+                     Using shot As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(shot)
+                         g.CopyFromScreen(Engine.ZWinForm.PointToScreen(New Point(25, 40)), Point.Empty, New Size(1, 1))
+                         Assert.Equal(Color.Blue.ToArgb(), shot.GetPixel(0, 0).ToArgb())
+                     End Using
+                 End Sub)
+    End Sub
+
+    <Fact>
     Public Sub LabelButtonAndTextBoxAreCreated()
         RunProgram({
             155, 554, 11, 1, 0, 0, 11, 5, 0, 0, 11, 6, 0, 0, 11, 70, 0, 0, 11, 20, 0, 0, 5, 0, 0, 0,     ' label 1 at 5, 6, 70 x 20, "Name"
