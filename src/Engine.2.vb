@@ -1108,7 +1108,7 @@ procerror:
                     ReDim tplaybuffer(stmResources.Length)
                     stmResources.Read(tplaybuffer, 0, stmResources.Length)
                     tstrBuild = New System.Text.StringBuilder
-                    For i = 0 To tplaybuffer.Length - 1
+                    For i = 0 To stmResources.Length - 1
                         tstrBuild.Append(Chr(tplaybuffer(i)))
                     Next
                     rstr = tstrBuild.ToString()

@@ -191,7 +191,7 @@ Partial Module Engine
                 Dim streamid As Integer = curprog.getcodeinc
                 Dim loc As Integer = getvalue(curprog, 0)
 
-                If FileIO(streamid) Is Nothing Then Return CInt("")
+                If FileIO(streamid) Is Nothing Then Return -1
                 If FileIO(streamid).Status = 0 Then Exit Select
                 If FileIO(streamid).Status = 1 Then
                     FileIO(streamid).SR.BaseStream.Seek(loc, SeekOrigin.Begin)
@@ -515,9 +515,8 @@ Partial Module Engine
             ' Script positions are 1-based and Insert takes a 0-based index. Position 3 inserts
             ' before the third character, so "abc" gives "ab" & t & "c".
             loc = loc - 1
-            ' Position 0 or less becomes index 1, after the first character. On an empty s that
-            ' index throws and s comes back unchanged.
-            If loc < 0 Then loc = 1
+            ' Position 0 or less becomes index 0, before the first character.
+            If loc < 0 Then loc = 0
             runinsert = s.Insert(loc, t)
         Catch
             runinsert = s

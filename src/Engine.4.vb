@@ -152,6 +152,7 @@ Partial Module Engine
             ColorBox.Dispose()
             Return cl
         End If
+        ColorBox.Dispose()
         Return Nothing
 
     End Function

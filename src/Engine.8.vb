@@ -267,7 +267,7 @@ evalop:
                     tnum = tnum Mod buf1
                     Continue Do
                 Case Tokens.power
-                    tnum = tnum * buf1
+                    tnum = tnum ^ buf1
                     Continue Do
                 Case 10 'div
                     ' Both sides go through CLng first. A divisor that rounds to 0 raises a
@@ -376,7 +376,7 @@ functions:
                     buf1 = CSng(System.Math.Sqrt(getfloatvalue(curprog, 0)))
                     GoTo evalop
                 Case Tokens.plpi
-                    buf1 = 1
+                    buf1 = CSng(System.Math.PI)
                     GoTo evalop
                 Case Tokens.runrandom
                     buf1 = runrandom(curprog)

@@ -230,7 +230,7 @@ Partial Module Engine
             Case 8
                 getvalue = getvalue Mod temp
             Case 9
-                getvalue *= temp
+                getvalue = getvalue ^ temp
             ' Integer division truncates, so 7 \ 2 gives 3. A zero divisor, here or in Mod, raises
             ' an error that goes to the handler.
             Case 10

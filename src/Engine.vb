@@ -529,7 +529,7 @@ Partial Module Engine
                     ' On a mismatch, the next code word is the jump target for the following case
                     ' test. On a match that word is read and discarded below.
                     curprog.codepos = curprog.getcodeinc
-                    Exit Sub
+                    GoTo casemissed
                 End If
             Case 1
                 floati = getfloatvalue(curprog, 0)
@@ -537,20 +537,23 @@ Partial Module Engine
                 ' value exactly.
                 If floati <> runselectvaluefloat(runselectidx) Then
                     curprog.codepos = curprog.getcodeinc
-                    Exit Sub
+                    GoTo casemissed
                 End If
             Case 2
                 stringi = getstringvalue(curprog, 0)
                 If stringi <> runselectvaluestring(runselectidx) Then
                     curprog.codepos = curprog.getcodeinc
-                    Exit Sub
+                    GoTo casemissed
                 End If
         End Select
         inti = curprog.getcodeinc
-        ' A select level is popped by the first matching case or by case else. If every case
-        ' misses and there is no case else, the entry stays on the stack and the next select
-        ' pushes above it.
+        ' A select level is popped by the first matching case, by case else, or by a last case
+        ' that misses.
         runselectidx = runselectidx - 1
+        Exit Sub
+casemissed:
+        ' A miss whose target is neither another case nor case else leaves the select unmatched.
+        If progdata.code(curprog.codepos) <> returncode.RETURNCASE And progdata.code(curprog.codepos) <> returncode.RETURNCASEELSE Then runselectidx = runselectidx - 1
     End Sub
 
     Public Sub runcaseelse(ByVal curprog As EngineObj.progdef)
@@ -846,6 +849,7 @@ Partial Module Engine
                 Try
                     oKey.SetValue(valuename, valuevalue)
                 Catch
+                    If oKey IsNot Nothing Then oKey.Close()
                     runregsetvalue = 0
                     Exit Function
                 End Try
@@ -863,6 +867,7 @@ Partial Module Engine
                 Try
                     oKey.SetValue(valuename, valuevalue)
                 Catch
+                    If oKey IsNot Nothing Then oKey.Close()
                     runregsetvalue = 0
                     Exit Function
                 End Try
@@ -880,6 +885,7 @@ Partial Module Engine
                 Try
                     oKey.SetValue(valuename, valuevalue)
                 Catch
+                    If oKey IsNot Nothing Then oKey.Close()
                     runregsetvalue = 0
                     Exit Function
                 End Try
@@ -897,6 +903,7 @@ Partial Module Engine
                 Try
                     oKey.SetValue(valuename, valuevalue)
                 Catch
+                    If oKey IsNot Nothing Then oKey.Close()
                     runregsetvalue = 0
                     Exit Function
                 End Try

@@ -131,4 +131,17 @@ Public Class EngineTests
         Assert.Equal("second" & vbCrLf, RunProgram(code, {"first", "second"}))
     End Sub
 
+    <Fact>
+    Public Sub PowerRaisesAndPiIsPi()
+        Dim code() As Integer = {
+            1, 0, 11, 2, 0, 11, 3, 9, 0,      ' i0 = 2 ^ 3
+            25, 0, 18, 0, 0, 11, 3, 9, 0,     ' f0 = 1.5 ^ 3
+            25, 1, 41, 94, 0, 0,              ' f1 = pi
+            0}                                ' end
+        RunProgram(code, Nothing, {1.5F})
+        Assert.Equal(8, EngineObj.prog.intvarbs(0))
+        Assert.Equal(3.375F, EngineObj.prog.floatvarbs(0))
+        Assert.Equal(CSng(Math.PI), EngineObj.prog.floatvarbs(1))
+    End Sub
+
 End Class

@@ -105,4 +105,21 @@ Public Class FlowTests
         Assert.Equal("3" & vbCrLf, RunProgram(code, Nothing, {1.0F, 3.0F}))
     End Sub
 
+    ''' <summary>
+    ''' A select that no case matches, with no case else, run 60 times: each pass must take its
+    ''' level off the select stack, whose slots go up to 50.
+    ''' </summary>
+    <Fact>
+    Public Sub UnmatchedSelectInLoopLeavesNoLevel()
+        Dim code() As Integer = {
+            108, 2, 0, 0, 0,                              ' 0: select i0
+            111, 11, -1, 0, 0, 11,                        ' 5: case -1 (else 11)
+            1, 0, 2, 0, 0, 11, 1, 1, 0,                   ' 11: i0 = i0 + 1
+            11, 0, 35, 2, 0, 0, 0, 1, 11, 60, 0, 0, 0,    ' 20: if i0 < 60 (else 35)
+            2, 0,                                         ' 33: goto 0
+            23, 2, 0, 0, 35,                              ' 35: print i0
+            0}                                            ' 40: end
+        Assert.Equal("60" & vbCrLf, RunProgram(code))
+    End Sub
+
 End Class

@@ -160,4 +160,21 @@ Public Class IoTests
             0}))                                  ' end
     End Sub
 
+    <Fact>
+    Public Sub SeekOnUnopenedSlotGivesMinusOne()
+        Assert.Equal("-1" & vbCrLf, RunProgram({
+            23, 160, 626, 4, 11, 0, 0, 0, 0, 35,  ' print fseek(#4, 0), a slot never opened
+            0}))                                  ' end
+    End Sub
+
+    ''' <summary>
+    ''' resource.txt is embedded in the test assembly as ZeusRunTimeKR.Tests.resource.txt.
+    ''' </summary>
+    <Fact>
+    Public Sub EmbeddedResourceReadWithoutTrailingNul()
+        Assert.Equal("ABC" & vbCrLf, RunProgram({
+            23, 159, 647, 5, 0, 0, 0, 5, 1, 0, 0, 0, 35, ' print fileloadresource("ZeusRunTimeKR.Tests", "resource.txt")
+            0}, {"ZeusRunTimeKR.Tests", "resource.txt"}))
+    End Sub
+
 End Class
