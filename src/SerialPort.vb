@@ -316,7 +316,9 @@ Public Class SerialPort
     Public Sub Purge()
         If m_Handle = -1 Then Return
         ' Does nothing while the port is closed.
-        m_RxBuffer = Nothing
+        SyncLock Me
+            m_RxBuffer = Nothing
+        End SyncLock
     End Sub
 
     Public ReadOnly Property CommID() As Int32
@@ -401,8 +403,7 @@ Public Class SerialPort
     ''' reported once.
     ''' </summary>
     Public Function Comerrors() As Int32
-        Comerrors = m_Errors
-        m_Errors = 0
+        Comerrors = System.Threading.Interlocked.Exchange(m_Errors, 0)
     End Function
 
     ''' <summary>
@@ -410,9 +411,10 @@ Public Class SerialPort
     ''' </summary>
     Public Function InputArray() As Byte()
         If Not m_RxBuffer Is Nothing Then
-            Dim RecBuff(m_RxBuffer.Length - 1) As Byte
-            ' Locks on ReadThread, so this relies on the port being open.
-            SyncLock Me.ReadThread
+            Dim RecBuff() As Byte
+            ' Sized under the lock, so bytes the read thread adds meanwhile are copied too.
+            SyncLock Me
+                ReDim RecBuff(m_RxBuffer.Length - 1)
                 m_RxBuffer.CopyTo(RecBuff, 0)
                 m_RxBuffer = Nothing
             End SyncLock
@@ -428,7 +430,7 @@ Public Class SerialPort
         On Error Resume Next
         If Not m_RxBuffer Is Nothing Then
             If m_RxBuffer.Length > 0 Then
-                SyncLock Me.ReadThread
+                SyncLock Me
                     Dim RecBuff() As Byte
                     ReDim RecBuff(m_RxBuffer.Length - 1)
                     m_RxBuffer.CopyTo(RecBuff, 0)
@@ -456,7 +458,7 @@ Public Class SerialPort
         If Not m_RxBuffer Is Nothing Then
             If m_RxBuffer.Length > 0 Then
                 Dim RecBuff() As Byte
-                SyncLock Me.ReadThread
+                SyncLock Me
                     ReDim RecBuff(m_RxBuffer.Length - 1)
                     m_RxBuffer.CopyTo(RecBuff, 0)
                     m_RxBuffer = Nothing
@@ -554,7 +556,7 @@ Public Class SerialPort
         Get
             If PortOpen And Not IsNothing(m_RxBuffer) Then
                 Dim SerialCount As Int32
-                SyncLock Me.ReadThread
+                SyncLock Me
                     SerialCount = m_RxBuffer.Length
                 End SyncLock
                 InBufferCount = SerialCount
@@ -586,6 +588,10 @@ Public Class SerialPort
             If m_Handle <> -1 Then
                 ' Set the state of the comms resource
                 UpdateCommState()
+                ' Lines switched on while the port was closed are raised now; lines left off keep
+                ' the state the driver and UpdateCommState give them.
+                If m_RTSEnable Then EscapeCommFunction(m_Handle, ControlLines.SetRTS)
+                If m_DTREnable Then EscapeCommFunction(m_Handle, ControlLines.SetDTR)
 
                 ' start the read thread
                 ReadThread = New System.Threading.Thread(AddressOf ReadThreadProc)
@@ -830,7 +836,7 @@ Public Class SerialPort
                 Application.DoEvents()
             Else
                 ckarray(gz) = ReadBuff(0)
-                If gz >= tbytes - 1 Then
+                If gz >= tbytes - 1 Or gz = 3 Then
                     Exit Do
                 End If
                 gz += 1
@@ -842,6 +848,8 @@ Public Class SerialPort
         ' returns 1234h (4660).
         If tbytes = 2 Then Return ckarray(0) * &H100 + ckarray(1)
         If tbytes = 3 Then Return ckarray(0) * &H10000 + ckarray(1) * &H100 + ckarray(2)
+        ' Four or more give the first four bytes; shifts, as the top byte can pass Int32's range.
+        If tbytes >= 4 Then Return (ckarray(0) << 24) Or (ckarray(1) << 16) Or (ckarray(2) << 8) Or ckarray(3)
     End Function
 
     Private Sub ReadThreadProc()
@@ -870,7 +878,7 @@ Public Class SerialPort
             If ReadLen > 0 Then
                 Try
                     ' move data to local buffer
-                    SyncLock Me.ReadThread
+                    SyncLock Me
                         ' find length of exisitng data
                         Dim prevlen As Integer = 0
                         If Not IsNothing(m_RxBuffer) Then
@@ -1001,6 +1009,7 @@ Public Class SerialPort
             Return m_RTSEnable
         End Get
         Set(ByVal NewRTSEnable As Boolean)
+            m_RTSEnable = NewRTSEnable
             If m_Handle <> -1 Then
                 If NewRTSEnable Then
                     EscapeCommFunction(m_Handle, ControlLines.SetRTS)
@@ -1018,6 +1027,7 @@ Public Class SerialPort
             Return m_DTREnable
         End Get
         Set(ByVal NewDTREnable As Boolean)
+            m_DTREnable = NewDTREnable
             If m_Handle <> -1 Then
                 If NewDTREnable Then
                     EscapeCommFunction(m_Handle, ControlLines.SetDTR)
@@ -1116,7 +1126,7 @@ Public Class SerialPort
             ' Now close the comm port
             Retval = CloseHandle(m_Handle)
             ' Test for unsuccessful port close
-            If Retval < 0 Then Throw New Exception("Unable to close serial port.")
+            If Retval = 0 Then Throw New Exception("Unable to close serial port.")
         End If
         Return -1
     End Function

@@ -36,6 +36,17 @@ Public Class SerialTests
     End Sub
 
     <Fact>
+    Public Sub LinesSetWhileClosedAreKept()
+        Dim code() As Integer = {
+            145, 509, 11, 3, 0, 0, 11, 1, 0, 0,   ' comdtr slot 3 on
+            145, 510, 11, 3, 0, 0, 11, 1, 0, 0,   ' comrts slot 3 on
+            0}                                    ' end
+        RunProgram(code)
+        Assert.True(Engine.SerialIO(3).DTREnable)
+        Assert.True(Engine.SerialIO(3).RTSEnable)
+    End Sub
+
+    <Fact>
     Public Sub OutputPurgeCloseOnClosedPortReturnOne()
         Dim code() As Integer = {
             23, 36, 33, 145, 511, 11, 1, 0, 0, 5, 0, 0, 0, 0, 0, 0, 35, ' print comoutput(1, "AT")
