@@ -27,8 +27,8 @@ Public Class GPSdecoder
     ''' <summary>
     ''' Latitude comes as ddmm.mmmm: two degree characters, then minutes. The result is in
     ''' millionths of a degree, rounded: "4807.038" gives 48 + 7.038/60 = 48.1173, which becomes
-    ''' 48117300. The hemisphere is not applied. m_Latitude is Nothing until the first decode, and
-    ''' .Length on Nothing throws.
+    ''' 48117300. The hemisphere is not applied. Before the first decode the fields are Nothing and
+    ''' the result is 0.
     ''' </summary>
     Public ReadOnly Property GPSlatitudedec() As Integer
         Get
@@ -37,7 +37,7 @@ Public Class GPSdecoder
                 Dim d_latitudedegree As String
                 Dim d_latitudeminute As String
                 Dim unit_latitude As Double
-                If m_Latitude.Length > 7 And m_Longitude.Length > 9 Then
+                If Len(m_Latitude) > 7 And Len(m_Longitude) > 8 Then
                     d_latitudedegree = Mid(m_Latitude, 1, 2)
                     d_latitudeminute = Mid(m_Latitude, 3, 99)
 
@@ -64,7 +64,7 @@ Public Class GPSdecoder
                 Dim unit_longitude As Double
                 Dim decimal_longitude As Integer
 
-                If m_Longitude.Length > 9 Then
+                If Len(m_Longitude) > 8 Then
                     d_longitudedegree = Mid(m_Longitude, 1, 3)
                     d_longitudeminute = Mid(m_Longitude, 4, 99)
 
@@ -99,7 +99,7 @@ Public Class GPSdecoder
                 Dim unitcalc2 As Double
                 Dim unit_latitude2 As Integer
                 Dim unit_longitude2 As Integer
-                If m_Latitude.Length > 7 And m_Longitude.Length > 9 Then
+                If Len(m_Latitude) > 7 And Len(m_Longitude) > 8 Then
                     d_latitudedegree = Mid(m_Latitude, 1, 2)
                     d_latitudeminute = Mid(m_Latitude, 3, 99)
                     unit_latitude = Val(d_latitudedegree) + (Val(d_latitudeminute) / 60)
@@ -376,6 +376,11 @@ Public Class GPSdecoder
                 Catch
 
                 End Try
+                ' A missing or malformed time or date leaves no local time or date.
+                If ex IsNot Nothing Or UTC_Time Is Nothing Or UTC_Date Is Nothing Then
+                    m_LocalTime = ""
+                    m_LocalDate = ""
+                End If
                 Try
                     ' The Latitude and Longitude properties take SyncLock Me again. This works
                     ' because Monitor locks are reentrant on the same thread.
@@ -383,6 +388,9 @@ Public Class GPSdecoder
                 Catch
                     m_DecimalLat = 0
                 End Try
+                If LatitudeHemisphere = "S" Then
+                    m_DecimalLat = -1 * m_DecimalLat
+                End If
                 ' Degrees are split two characters before the decimal point, so the degree width
                 ' follows the field: "01131.000" gives 11 + 31/60. Without a point Substring
                 ' throws, and the value becomes 0.
@@ -392,7 +400,7 @@ Public Class GPSdecoder
                 Catch
                     m_DecimalLon = 0
                 End Try
-                ' West is negative here, whereas GPSunitlat and GPSunitlong negate east.
+                ' South and west are negative here, whereas GPSunitlong negates east.
                 If LongitudeHemisphere = "W" Then
                     m_DecimalLon = -1 * m_DecimalLon
                 End If
@@ -413,10 +421,10 @@ Public Class GPSdecoder
             c = ""
            
         Else
-            ' Without a complete pair the buffer is capped: past 3000 characters only the first
-            ' 2000 are kept, so the newer text is dropped.
+            ' Without a complete pair the buffer is capped: past 3000 characters only the last
+            ' 2000 are kept, so the older text is dropped.
             If c.Length > 3000 Then
-                c = Microsoft.VisualBasic.Left(c, 2000) 
+                c = Microsoft.VisualBasic.Right(c, 2000) 
             End If
         End If
 

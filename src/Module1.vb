@@ -293,18 +293,19 @@ Begin:
                 Flag = 1
                 Length2 = pos1
             End If
-            If pos1 > slen Then Return (-1)
+            If pos1 >= slen Then Return (-1)
         ElseIf ch = "?" Then
             If Flag = 0 Then
                 Flag = 1
                 Length2 = pos1
             End If
-            If pos1 > slen Then Return (-1)
+            If pos1 >= slen Then Return (-1)
         ElseIf ch = "n" Then
             If Flag = 0 Then
                 Flag = 1
                 Length2 = pos1
             End If
+            If pos1 >= slen Then Return (-1)
             ' ASCII digits only (48-57); other Unicode digits do not match "n".
             If Asc(src.Substring(pos1, 1)) >= 48 And Asc(src.Substring(pos1, 1)) <= 57 Then
                 q1 = 1
@@ -315,6 +316,7 @@ Begin:
                 Flag = 1
                 Length2 = pos1
             End If
+            If pos1 >= slen Then Return (-1)
             ' ASCII letters only (A-Z, a-z); accented letters do not match "a".
             If (Asc(src.Substring(pos1, 1)) >= 65 And Asc(src.Substring(pos1, 1)) <= 90) Or (Asc(src.Substring(pos1, 1)) >= 97 And Asc(src.Substring(pos1, 1)) <= 122) Then
                 q1 = 1
@@ -326,6 +328,7 @@ Begin:
                 Flag = 1
                 Length2 = pos1
             End If
+            If pos1 >= slen Then Return (-1)
             If pat.Substring(i1, 1) = "^" Then
                 itemp1 = 1
                 i1 = i1 + 1
@@ -371,8 +374,9 @@ Begin:
 
             itemp2 = slen - pos1
             ' Tries the tails of src as matches for the rest of the pattern, starting with the
-            ' last single char and growing one char at a time; q counts the tails tried.
-            While (1 And (strmatch(0, src.Substring(pos1 + itemp2 - 1), pat.Substring(i1)) = -1))
+            ' last single char and growing one char at a time, back to the char after the last
+            ' matched one; q counts the tails tried.
+            While (itemp2 > 0 AndAlso (strmatch(0, src.Substring(pos1 + itemp2 - 1), pat.Substring(i1)) = -1))
                 q = q + 1
                 itemp2 = itemp2 - 1
             End While
@@ -389,6 +393,7 @@ Begin:
                 Flag = 1
                 Length2 = pos1
             End If
+            If pos1 >= slen Then Return (-1)
             If src.Substring(pos1, 1) = pat.Substring(i1, 1) Then
                 q1 = 1
             Else : q1 = 0
@@ -508,7 +513,13 @@ Begin:
                 ElseIf cmd = "%" Then
                     val2 = pop()
                     val1 = pop()
-                    push(val1 Mod val2)
+                    ' Modulo by zero yields 0, as division does.
+                    Try
+                        tres = val1 Mod val2
+                    Catch ex As Exception
+                        tres = 0
+                    End Try
+                    push(tres)
                 ElseIf cmd = "*" Then
                     val1 = pop()
                     val2 = pop()
@@ -737,6 +748,8 @@ nofileexit:
             fromto = Module1.cSTRINGtoFLOAT
         ElseIf cnvfrom = ctypefloat And cnvto = ctypeint Then
             fromto = Module1.cFLOATtoINT
+        ElseIf cnvfrom = ctypefloat And cnvto = ctypestring Then
+            fromto = Module1.cFLOATtoSTRING
         ElseIf cnvfrom = ctypeint And cnvto = ctypefloat Then
             fromto = Module1.cINTtoFLOAT
         ElseIf cnvfrom = ctypeint And cnvto = ctypestring Then

@@ -160,4 +160,44 @@ Public Class IoTests
             0}))                                  ' end
     End Sub
 
+    <Fact>
+    Public Sub GpsBufferKeepsNewestTextWhenCapped()
+        Dim code() As Integer = {
+            151, 526, 5, 0, 0, 0,                 ' gpsload noise and a GPRMC sentence
+            151, 526, 5, 1, 0, 0,                 ' gpsload a GPGGA sentence
+            23, 36, 33, 151, 535, 0, 0, 0, 35,    ' print satellites (int)
+            0}                                    ' end
+        Assert.Equal("11" & vbCrLf, RunProgram(code, {
+            New String("x"c, 2950) & "$GPRMC,123519,A,4807.0380,N,01131.0000,E,022.4,084.4,230394,003.1,W*6A" & vbCrLf,
+            "$GPGGA,123519,4807.0380,N,01131.0000,E,1,11,0.9,545.4,M,46.9,M,,*47" & vbCrLf}))
+    End Sub
+
+    <Fact>
+    Public Sub GpsPositionFromThreeMinuteDecimals()
+        Dim code() As Integer = {
+            151, 526, 5, 0, 0, 0,                 ' gpsload sentences
+            23, 36, 33, 151, 541, 0, 0, 0, 35,    ' print latitude in millionths (int)
+            23, 36, 33, 151, 542, 0, 0, 0, 35,    ' print longitude in millionths (int)
+            0}                                    ' end
+        Assert.Equal("48117300" & vbCrLf & "11516667" & vbCrLf, RunProgram(code, {
+            "$GPRMC,123519,A,4807.038,N,01131.000,E,022.4,084.4,230394,003.1,W*6A" & vbCrLf &
+            "$GPGGA,123519,4807.038,N,01131.000,E,1,08,0.9,545.4,M,46.9,M,,*47" & vbCrLf}))
+    End Sub
+
+    <Fact>
+    Public Sub GpsPositionIsZeroBeforeTheFirstDecode()
+        Dim gps As New GPSdecoder()
+        Assert.Equal(0, gps.GPSlatitudedec)
+        Assert.Equal(0, gps.GPSlongitudedec)
+        Assert.Equal(0, gps.GPSunitlat)
+    End Sub
+
+    <Fact>
+    Public Sub GpsSouthernFixGivesNegativeDecimalLatitude()
+        Dim gps As New GPSdecoder()
+        gps.GPSStream("$GPRMC,123519,A,4807.0380,S,01131.0000,W,022.4,084.4,230394,003.1,W*6A" & vbCrLf &
+                      "$GPGGA,123519,4807.0380,S,01131.0000,W,1,08,0.9,545.4,M,46.9,M,,*47" & vbCrLf)
+        Assert.Equal(-48.1173, gps.DecimalLatitude, 4)
+    End Sub
+
 End Class
