@@ -99,7 +99,7 @@ Public Class KRDB
         Return 1
     End Function
     Public Function OpenIDX(ByVal fname As String, ByVal tmode As Byte) As Int32
-        If FileOpen = 1 Then
+        If IDXFileOpen = 1 Then
             Return False
         End If
         If tmode <= 0 Or tmode > 6 Then
@@ -163,12 +163,16 @@ Public Class KRDB
             End If
             Select Case FieldType(Index)
                 Case 1
-                    ' Cuts the value to tLen characters so the string always fits its slot.
+                    ' Cuts the value to tLen characters, then on until its UTF-8 bytes (what
+                    ' BinaryWriter writes) fit the slot too, never keeping half a surrogate pair.
                     If Value.Length > FieldLens(Index) - FieldAdd(Index) Then
                         CurRecordStrings(Index) = Mid(Value, 1, FieldLens(Index) - FieldAdd(Index))
                     Else
                         CurRecordStrings(Index) = (Value)
                     End If
+                    Do While System.Text.Encoding.UTF8.GetByteCount(CurRecordStrings(Index)) > FieldLens(Index) - FieldAdd(Index) Or Char.IsHighSurrogate(Right(CurRecordStrings(Index), 1))
+                        CurRecordStrings(Index) = Left(CurRecordStrings(Index), Len(CurRecordStrings(Index)) - 1)
+                    Loop
                 Case 2
                     ' Val returns 0 for text that does not start with a number. Its Double result
                     ' is rounded on assignment.
@@ -266,8 +270,8 @@ Public Class KRDB
         For i = 0 To FieldIndex - 1
             Select Case FieldType(i)
                 Case 1
-                    ' Padding to tLen characters keeps the written size equal to the slot width.
-                    RecordWrite.Write(CurRecordStrings(i).PadRight(FieldLens(i) - FieldAdd(i), Chr(0)))
+                    ' Padding with NULs to tLen bytes keeps the written size equal to the slot width.
+                    RecordWrite.Write(CurRecordStrings(i).PadRight(FieldLens(i) - FieldAdd(i) - System.Text.Encoding.UTF8.GetByteCount(CurRecordStrings(i)) + CurRecordStrings(i).Length, Chr(0)))
                 Case 2
                     RecordWrite.Write(CurRecordIntegers(i))
                 Case 3
@@ -293,7 +297,7 @@ Public Class KRDB
             For i = 0 To FieldIndex - 1
                 Select Case FieldType(i)
                     Case 1
-                        RecordWrite.Write(CurRecordStrings(i).PadRight(FieldLens(i) - FieldAdd(i), Chr(0)))
+                        RecordWrite.Write(CurRecordStrings(i).PadRight(FieldLens(i) - FieldAdd(i) - System.Text.Encoding.UTF8.GetByteCount(CurRecordStrings(i)) + CurRecordStrings(i).Length, Chr(0)))
                     Case 2
                         RecordWrite.Write(CurRecordIntegers(i))
                     Case 3
@@ -319,7 +323,7 @@ Public Class KRDB
             For i = 0 To FieldIndex - 1
                 Select Case FieldType(i)
                     Case 1
-                        RecordWrite.Write(CurRecordStrings(i).PadRight(FieldLens(i) - FieldAdd(i), Chr(0)))
+                        RecordWrite.Write(CurRecordStrings(i).PadRight(FieldLens(i) - FieldAdd(i) - System.Text.Encoding.UTF8.GetByteCount(CurRecordStrings(i)) + CurRecordStrings(i).Length, Chr(0)))
                     Case 2
                         RecordWrite.Write(CurRecordIntegers(i))
                     Case 3

@@ -81,6 +81,7 @@ Public Class ZeusForm
   ''' Points sent to a slot that ZeusCreatePoly has not created are ignored.
   ''' </summary>
   Public Sub ZeusAddPoint(ByVal myitem As Integer, ByVal tx As Integer, ByVal ty As Integer)
+    If myitem >= ZeusPolyArray.Length Then Exit Sub
     If ZeusPolys(myitem) = 0 Then Exit Sub
     ZeusPolyArray(myitem).AddPoint(tx, ty)
   End Sub
@@ -296,6 +297,7 @@ Public Class ZeusForm
         ZeusImages(myitem) = 1
         ZeusImageArray(myitem) = New ZeusImage
       End If
+      If Not ZeusImageArray(myitem).tg Is Nothing Then ZeusImageArray(myitem).tg.Dispose()
       If ZeusImageArray(myitem).imageloaded = 1 Then
         If Not ZeusImageArray(myitem).img Is Nothing Then ZeusImageArray(myitem).img.Dispose()
       End If
@@ -339,7 +341,6 @@ Public Class ZeusForm
       ZeusImageArray(myitem).targHeight = targH
       ZeusImageArray(myitem).targWidth = targW
       ZeusImageArray(myitem).Visible = False
-      ZeusImageArray(myitem).imageloaded = 1
       Return myitem
     End If
   End Function
@@ -365,7 +366,6 @@ Public Class ZeusForm
       ZeusImageArray(myitem).targHeight = targH
       ZeusImageArray(myitem).targWidth = targW
       ZeusImageArray(myitem).Visible = False
-      ZeusImageArray(myitem).imageloaded = 1
       Return myitem
     End If
   End Function
@@ -486,6 +486,7 @@ Public Class ZeusForm
     End Sub
     Public Sub ClearPoints()
       ArrayPoints = Nothing
+      PointCount = 0
     End Sub
   End Class
   ''' <summary>
@@ -542,6 +543,7 @@ Public Class ZeusForm
     Public Sub LoadBitmap(ByVal tfile As String)
       Try
         tfile = procpath(tfile)
+        If Not tg Is Nothing Then tg.Dispose()
         If imageloaded = 1 Then
           img.Dispose()
         End If
@@ -568,6 +570,7 @@ Public Class ZeusForm
         Dim astream As System.IO.Stream
         Dim xtfile As String = System.Reflection.Assembly.Load(tresource).GetName().Name.ToString()
         astream = System.Reflection.Assembly.Load(tresource).GetManifestResourceStream(xtfile + "." + tfile)
+        If Not tg Is Nothing Then tg.Dispose()
         If imageloaded = 1 Then
           img.Dispose()
         End If

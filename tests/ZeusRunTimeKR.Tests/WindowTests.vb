@@ -161,4 +161,30 @@ Public Class WindowTests
                  End Sub)
     End Sub
 
+    <Fact>
+    Public Sub PolygonCreatedAgainStartsEmptyAndPointsToNoSlotAreIgnored()
+        RunProgram({
+            155, 601, 11, 2, 0, 0,                                 ' create polygon 2
+            155, 602, 11, 2, 0, 0, 11, 10, 0, 0, 11, 10, 0, 0,     ' add point 10, 10
+            155, 602, 11, 2, 0, 0, 11, 50, 0, 0, 11, 10, 0, 0,     ' add point 50, 10
+            155, 601, 11, 2, 0, 0,                                 ' create polygon 2 again
+            155, 602, 11, 2, 0, 0, 11, 5, 0, 0, 11, 6, 0, 0,       ' add point 5, 6
+            155, 602, 11, 500, 0, 0, 11, 1, 0, 0, 11, 1, 0, 0,     ' add point to polygon 500, never created
+            0})                                                    ' end
+        OnWindow(Sub() Assert.Equal({New Point(5, 6)}, Engine.ZWinForm.ZeusPolyArray(2).ArrayPoints))
+    End Sub
+
+    <Fact>
+    Public Sub BitmapFromAMissingFileIsSkippedWhenDrawn()
+        Dim text As String = RunProgram({
+            155, 571, 11, 3, 0, 0, 5, 0, 0, 0, 11, 0, 0, 0, 11, 0, 0, 0, 11, 8, 0, 0, 11, 8, 0, 9,  ' load bitmap 3 at 0, 0, 8 x 8
+            155, 571, 11, 4, 0, 0, 5, 0, 0, 0, 11, 0, 0, 0, 11, 0, 0, 0, 11, 8, 0, 0, 11, 8, 0, 0,
+            11, 0, 0, 0, 11, 0, 0, 0, 11, 8, 0, 0, 11, 8, 0, 9,                                     ' load bitmap 4, source 0, 0, 8 x 8
+            155, 572, 11, 3, 0, 0, 11, 5, 0, 0, 11, 5, 0, 0,                                        ' draw bitmap 3 at 5, 5
+            155, 572, 11, 4, 0, 0, 11, 5, 0, 0, 11, 5, 0, 0,                                        ' draw bitmap 4 at 5, 5
+            23, 5, 1, 0, 35,                                                                        ' print "drawn"
+            0}, {Path.Combine(Path.GetTempPath(), "zeus-no-such-image.bmp"), "drawn"})               ' end
+        Assert.Equal("drawn" & vbCrLf, text)
+    End Sub
+
 End Class
