@@ -1,6 +1,6 @@
 Imports System.Math
 
-Imports ZeusRunTime.EngineObj
+Imports ZeusRunTime.KR.EngineObj
 
 Partial Module Engine
 

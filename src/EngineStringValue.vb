@@ -9,11 +9,6 @@ Imports System.drawing
 Imports Microsoft.Win32
 Imports Microsoft.VisualBasic
 
-Imports ZForm
-Imports Socket
-Imports ZComponent
-
-
 #End Region
 
 
