@@ -262,7 +262,7 @@ errexit:
         Dim i1 As Int32
         Dim Length1 As Int32
         Dim Flag As Int32
-        Dim Length2 As Int32
+        Dim matchstart As Int32
         Dim itemp2 As Int32
         Dim itemp1 As Int32
         Dim pos1 As Int32
@@ -275,7 +275,7 @@ errexit:
         pos1 = pos
         i1 = 0
         q1 = 1
-        Length2 = 0
+        matchstart = 0
         Dim slen As Integer = src.Length
         ' Empty src, pos outside src or an empty pattern all give -1 before any char is read.
         If slen = 0 Then Return -1
@@ -287,23 +287,23 @@ Begin:
         ch = pat.Substring(i1, 1)
         ' "." is a wildcard here, not a literal dot.
         If ch = "." Then
-            ' Length2 records where the match began (the first token that consumes a char), so a
+            ' matchstart records where the match began (the first token that consumes a char), so a
             ' trailing "*" can report it.
             If Flag = 0 Then
                 Flag = 1
-                Length2 = pos1
+                matchstart = pos1
             End If
             If pos1 >= slen Then Return (-1)
         ElseIf ch = "?" Then
             If Flag = 0 Then
                 Flag = 1
-                Length2 = pos1
+                matchstart = pos1
             End If
             If pos1 >= slen Then Return (-1)
         ElseIf ch = "n" Then
             If Flag = 0 Then
                 Flag = 1
-                Length2 = pos1
+                matchstart = pos1
             End If
             If pos1 >= slen Then Return (-1)
             ' ASCII digits only (48-57); other Unicode digits do not match "n".
@@ -314,7 +314,7 @@ Begin:
         ElseIf ch = "a" Then
             If Flag = 0 Then
                 Flag = 1
-                Length2 = pos1
+                matchstart = pos1
             End If
             If pos1 >= slen Then Return (-1)
             ' ASCII letters only (A-Z, a-z); accented letters do not match "a".
@@ -326,7 +326,7 @@ Begin:
             i1 = i1 + 1
             If Flag = 0 Then
                 Flag = 1
-                Length2 = pos1
+                matchstart = pos1
             End If
             If pos1 >= slen Then Return (-1)
             If pat.Substring(i1, 1) = "^" Then
@@ -367,7 +367,7 @@ Begin:
             ' consuming token matched, or slen if "*" was the first token.
             If i1 >= Length1 Then
                 If Flag = 1 Then
-                    Return (Length2)
+                    Return (matchstart)
                 End If
                 Return (slen)
             End If
@@ -391,7 +391,7 @@ Begin:
         Else
             If Flag = 0 Then
                 Flag = 1
-                Length2 = pos1
+                matchstart = pos1
             End If
             If pos1 >= slen Then Return (-1)
             If src.Substring(pos1, 1) = pat.Substring(i1, 1) Then
@@ -618,7 +618,6 @@ errexit:
     Public Function getword(ByVal startpos As Int32, ByVal src As String, ByRef dest As String, ByVal word As Int32, ByVal tokens As String) As Int32
         Dim i As Int32
         Dim i1 As Int32
-        Dim nocheck0 As Int32
         Dim length1 As Integer = src.Length
         Dim length2 As Integer = tokens.Length
         If length1 = 0 Then Return (-1)
@@ -666,7 +665,6 @@ errexit:
             End If
         End While
         i1 = 0
-        nocheck0 = 0
         While Not (src.Substring(i, 1) = tokens.Substring(i1, 1))
             i1 = i1 + 1
             If i1 >= length2 Then
@@ -704,8 +702,6 @@ errexit:
     Public Function loadfile(ByVal file As String) As String
         Dim sr As System.IO.StreamReader
         Dim lx As String
-        Dim si As Int32
-        si = 0
         On Error GoTo nofileexit
         sr = System.IO.File.OpenText(file)
         ' Error trapping ends after the open, so a failure while reading propagates to the caller.
@@ -714,7 +710,6 @@ errexit:
         While sr.Peek >= 0
             lx = sr.ReadLine
             loadfile = loadfile & lx & vbCrLf
-            si = 1
         End While
 
         sr.Close()
