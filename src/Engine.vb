@@ -95,7 +95,7 @@ Partial Module Engine
         For ytimer As Int32 = 1 To 50
             ' Ticks / 10000 gives milliseconds (10,000 ticks = 1 ms), so each timer 1 to 50 starts
             ' at the current time in ms.
-            zeustimers(ytimer) = CLng(Now.Ticks / 10000)
+            zeustimers(ytimer) = CLng(Now.Ticks / TimeSpan.TicksPerMillisecond)
         Next
         ConsoleMode = 0
         AllButtons = 0
@@ -264,12 +264,12 @@ Partial Module Engine
         ' Times are milliseconds since globaltics (Now.Ticks / 10000, since a tick is 100 ns). The
         ' difference must stay below Int32.MaxValue ms, about 24.8 days, or CInt throws
         ' OverflowException.
-        Dim mytime As Int32 = CInt((Now.Ticks - globaltics) / 10000)
+        Dim mytime As Int32 = CInt((Now.Ticks - globaltics) / TimeSpan.TicksPerMillisecond)
         Do
             If StopEngine = 1 Then
                 Exit Sub
             End If
-            mtime = CInt((Now.Ticks - globaltics) / 10000)
+            mtime = CInt((Now.Ticks - globaltics) / TimeSpan.TicksPerMillisecond)
             ' The test is strictly greater than, so the wait lasts more than tvalue ms; a negative
             ' tvalue returns on the first check.
             If mtime - mytime > tvalue Then
@@ -484,7 +484,7 @@ Partial Module Engine
                         ' MsgBox returns 2 for Cancel, which stops the engine. OK also leaves this
                         ' runmain level but does not touch StopEngine.
                         Dim agg As Int32 = MsgBox("Unhandled Commad " & inst.ToString & " (runmain)", MsgBoxStyle.OkCancel)
-                        If agg = 2 Then
+                        If agg = vbCancel Then
                             StopEngine = 1
                         End If
                         Exit Sub
@@ -598,9 +598,8 @@ casemissed:
         ' Only operation 526 is handled. Any other code reads no operands after the operation
         ' word.
         Select Case operation
-            Case 526
-                Dim x1 As String = getstringvalue(curprog, 0)
-                GPSDecode.GPSStream(x1)
+            Case tGPSLOAD
+                GPSDecode.GPSStream(getstringvalue(curprog, 0))
         End Select
     End Function
 
@@ -609,15 +608,15 @@ casemissed:
         Dim operation As Int32 = curprog.getcodeinc
         ' Codes 680 to 684 select the registry action; unknown codes read nothing further.
         Select Case operation
-            Case 680
+            Case tREGCREATEKEY
                 runregcreate(curprog)
-            Case 681
+            Case tREGDELETEKEY
                 runregdelete(curprog)
-            Case 682
+            Case tREGSETVALUE
                 runregsetvalue(curprog)
-            Case 683
+            Case tREGGETVALUE
                 runreggetvalue(curprog)
-            Case 684
+            Case tREGDELETEVALUE
                 runregdeletevalue(curprog)
         End Select
 

@@ -23,28 +23,28 @@ Partial Module Engine
 
             Select Case tcodeinc
 
-                Case 509            'UIC_IO_GETCOM_DTR
+                Case tCOMDTR            'UIC_IO_GETCOM_DTR
                     Return runcomdtr(curprog)
 
-                Case 510            'UIC_IO_GETCOM_RTS
+                Case tCOMRTS            'UIC_IO_GETCOM_RTS
                     Return runcomrts(curprog)
 
-                Case 512            'UIC_IO_GETCOM_PURGE
+                Case tCOMPURGE            'UIC_IO_GETCOM_PURGE
                     Return runcompurge(curprog)
 
-                Case 515            'UIC_IO_GETCOM_SUSPEND
+                Case tCOMBGSUSPEND            'UIC_IO_GETCOM_SUSPEND
                     Return runcomsuspend(curprog)
 
-                Case 517            'UIC_IO_GETCOM_GETPACKET
+                Case tCOMGETPACKET            'UIC_IO_GETCOM_GETPACKET
                     Return runcomgetpacket(curprog)
 
-                Case 501            'UIC_IO_GETCOM_CLOSE_CMD
+                Case tCOMCLOSE            'UIC_IO_GETCOM_CLOSE_CMD
                     Return runcomclose(curprog)
 
-                Case 511            'UIC_IO_GETCOM_OUTPUT
+                Case tCOMOUTPUT            'UIC_IO_GETCOM_OUTPUT
                     Return runcomoutput(curprog)
 
-                Case 502            'UIC_IO_GETCOM_INBUFFER
+                Case tCOMBUFF            'UIC_IO_GETCOM_INBUFFER
                     comport = getvalue(curprog, 0)
                     ' Port numbers are clamped into slots 1 to 5 instead of rejected. For example
                     ' 0 uses port 1 and 9 uses port 5. Every case below applies the same clamp.
@@ -60,7 +60,7 @@ Partial Module Engine
                     ' 0, still get the right arguments.
                     Return SerialIO(comport).InBufferCount
 
-                Case 503            'UIC_IO_GETCOM_STATUS
+                Case tCOMINPUT            'UIC_IO_GETCOM_STATUS
                     comport = getvalue(curprog, 0)
                     If (comport < 1) Then
                         comport = 1
@@ -75,11 +75,11 @@ Partial Module Engine
                     ' then rounds any fraction to an Integer.
                     Return CInt(Val(SerialIO(comport).InputString))
 
-                Case 500
+                Case tCOMOPEN
                     ''''''''''runcomopen
                     Return doruncom(curprog, 1)
 
-                Case 504            'UIC_IO_GETCOM_GETERRORS
+                Case tCOMERRORS            'UIC_IO_GETCOM_GETERRORS
                     ''''''''''''''''getcomerros
                     comport = getvalue(curprog, 0)
                     If (comport < 1) Then
@@ -92,7 +92,7 @@ Partial Module Engine
 
                     Return SerialIO(comport).Comerrors()
 
-                Case 505            'UIC_IO_GETCOM_CTS
+                Case tCOMCTS            'UIC_IO_GETCOM_CTS
                     ''''''''''''''getcomcts
                     comport = getvalue(curprog, 0)
                     If (comport < 1) Then
@@ -105,7 +105,7 @@ Partial Module Engine
 
                     Return SerialIO(comport).CTS
 
-                Case 506            'UIC_IO_GETCOM_DSR
+                Case tCOMDSR            'UIC_IO_GETCOM_DSR
                     '''''''''''''''''getcomdsr
                     comport = getvalue(curprog, 0)
                     If (comport < 1) Then
@@ -118,7 +118,7 @@ Partial Module Engine
 
                     Return SerialIO(comport).DSR
 
-                Case 507            'UIC_IO_GETCOM_SERIALSTATUS
+                Case tCOMSTATUS            'UIC_IO_GETCOM_SERIALSTATUS
                     ''''''''''''''getcomstatus
                     comport = getvalue(curprog, 0)
 
@@ -132,7 +132,7 @@ Partial Module Engine
 
                     Return SerialIO(comport).Comstatus
 
-                Case 513            'UIC_IO_GETCOM_WAITBYTE
+                Case tCOMWAITFORBYTE            'UIC_IO_GETCOM_WAITBYTE
                     ''''''''''''Waitbyte with fall through break check
                     Dim wTmpa As Integer
                     Dim wTmpb As Integer
@@ -159,7 +159,7 @@ Partial Module Engine
 
                     Return SerialIO(wTmpa).waitbyte(wTmpb)
 
-                Case 514            'UIC_IO_GETCOM_WAITWORD
+                Case tCOMWAITFORWORD            'UIC_IO_GETCOM_WAITWORD
                     ''''''''''waitword with fall through break check
                     Dim wTmpa As Integer
                     Dim wTmpb As Integer
@@ -184,7 +184,7 @@ Partial Module Engine
 
                     Return SerialIO(wTmpa).waitword(wTmpb)
 
-                Case 516            'UIC_IO_GETCOM_GETBYTE
+                Case tCOMGETBYTE            'UIC_IO_GETCOM_GETBYTE
                     'Timeout
                     comport = getvalue(curprog, 0)
                     If (comport < 1) Then
@@ -198,7 +198,7 @@ Partial Module Engine
 
                     Return SerialIO(comport).getbyte()
 
-                Case 518            'UIC_IO_COM_SENDWAITBYTE
+                Case tCOMSENDWAITBYTE            'UIC_IO_COM_SENDWAITBYTE
                     'Int, Timeout
                     '''''handles the wait fall into a nothing situation where the app breaks and no one ever consumes the break down the chain
                     Dim wTmpa As Integer
@@ -228,7 +228,7 @@ Partial Module Engine
 
                     Return SerialIO(wTmpa).sendwaitbyte(wTmpb, wTmpc)
 
-                Case 519            'UIC_IO_COM_SENDWAITWORD
+                Case tCOMSENDWAITWORD            'UIC_IO_COM_SENDWAITWORD
                     'Int, Timeout
                     '''''handles the wait fall into a nothing situation where the app breaks and no one ever consumes the break down the chain
                     Dim wTmpa As Integer
@@ -282,28 +282,28 @@ Partial Module Engine
             tcodeinc = curprog.getcodeinc
             Select Case tcodeinc
 
-                Case 509            'UIC_IO_GETCOM_DTR
+                Case tCOMDTR            'UIC_IO_GETCOM_DTR
                     Return runcomdtr(curprog).ToString
 
-                Case 510            'UIC_IO_GETCOM_RTS
+                Case tCOMRTS            'UIC_IO_GETCOM_RTS
                     Return runcomrts(curprog).ToString
 
-                Case 512            'UIC_IO_GETCOM_PURGE
+                Case tCOMPURGE            'UIC_IO_GETCOM_PURGE
                     Return runcompurge(curprog).ToString
 
-                Case 515            'UIC_IO_GETCOM_SUSPEND
+                Case tCOMBGSUSPEND            'UIC_IO_GETCOM_SUSPEND
                     Return runcomsuspend(curprog).ToString
 
-                Case 517            'UIC_IO_GETCOM_GETPACKET
+                Case tCOMGETPACKET            'UIC_IO_GETCOM_GETPACKET
                     Return runcomgetpacket(curprog).ToString
 
-                Case 501            'UIC_IO_GETCOM_CLOSE_CMD
+                Case tCOMCLOSE            'UIC_IO_GETCOM_CLOSE_CMD
                     Return runcomclose(curprog).ToString
 
-                Case 511            'UIC_IO_GETCOM_OUTPUT
+                Case tCOMOUTPUT            'UIC_IO_GETCOM_OUTPUT
                     Return runcomoutput(curprog).ToString
 
-                Case 502            'UIC_IO_GETCOM_INBUFFER
+                Case tCOMBUFF            'UIC_IO_GETCOM_INBUFFER
                     comport = getvalue(curprog, 0)
                     If (comport < 1) Then
                         comport = 1
@@ -315,7 +315,7 @@ Partial Module Engine
 
                     Return SerialIO(comport).InBufferCount.ToString
 
-                Case 503            'UIC_IO_GETCOM_STATUS
+                Case tCOMINPUT            'UIC_IO_GETCOM_STATUS
                     comport = getvalue(curprog, 0)
                     If (comport < 1) Then
                         comport = 1
@@ -327,11 +327,11 @@ Partial Module Engine
 
                     Return SerialIO(comport).InputString()
 
-                Case 500
+                Case tCOMOPEN
                     ''''''''''runcomopen
                     Return doruncom(curprog, 1).ToString
 
-                Case 504            'UIC_IO_GETCOM_GETERRORS
+                Case tCOMERRORS            'UIC_IO_GETCOM_GETERRORS
                     ''''''''''''''''getcomerros
                     comport = getvalue(curprog, 0)
                     If (comport < 1) Then
@@ -344,7 +344,7 @@ Partial Module Engine
 
                     Return SerialIO(comport).Comerrors().ToString
 
-                Case 505            'UIC_IO_GETCOM_CTS
+                Case tCOMCTS            'UIC_IO_GETCOM_CTS
                     ''''''''''''''getcomcts
                     comport = getvalue(curprog, 0)
                     If (comport < 1) Then
@@ -357,7 +357,7 @@ Partial Module Engine
 
                     Return SerialIO(comport).CTS.ToString
 
-                Case 506            'UIC_IO_GETCOM_DSR
+                Case tCOMDSR            'UIC_IO_GETCOM_DSR
                     '''''''''''''''''getcomdsr
                     comport = getvalue(curprog, 0)
                     If (comport < 1) Then
@@ -370,7 +370,7 @@ Partial Module Engine
 
                     Return SerialIO(comport).DSR.ToString
 
-                Case 507            'UIC_IO_GETCOM_SERIALSTATUS
+                Case tCOMSTATUS            'UIC_IO_GETCOM_SERIALSTATUS
                     ''''''''''''''getcomstatus
                     comport = getvalue(curprog, 0)
 
@@ -384,7 +384,7 @@ Partial Module Engine
 
                     Return SerialIO(comport).Comstatus.ToString
 
-                Case 513            'UIC_IO_GETCOM_WAITBYTE
+                Case tCOMWAITFORBYTE            'UIC_IO_GETCOM_WAITBYTE
                     Dim wTmpa As Integer
                     Dim wTmpb As Integer
 
@@ -406,7 +406,7 @@ Partial Module Engine
 
                     Return SerialIO(wTmpa).waitbyte(wTmpb).ToString
 
-                Case 514            'UIC_IO_GETCOM_WAITWORD
+                Case tCOMWAITFORWORD            'UIC_IO_GETCOM_WAITWORD
                     ''''''''''waitword
                     Dim wTmpa As Integer
                     Dim wTmpb As Integer
@@ -429,7 +429,7 @@ Partial Module Engine
 
                     Return SerialIO(wTmpa).waitword(wTmpb).ToString
 
-                Case 516            'UIC_IO_GETCOM_GETBYTE
+                Case tCOMGETBYTE            'UIC_IO_GETCOM_GETBYTE
                     'Timeout
                     comport = getvalue(curprog, 0)
                     If (comport < 1) Then
@@ -442,7 +442,7 @@ Partial Module Engine
 
                     Return SerialIO(comport).getbyte.ToString
 
-                Case 518            'UIC_IO_COM_SENDWAITBYTE
+                Case tCOMSENDWAITBYTE            'UIC_IO_COM_SENDWAITBYTE
                     'Int, Timeout
                     Dim wTmpa As Integer
                     Dim wTmpb As String
@@ -467,7 +467,7 @@ Partial Module Engine
 
                     Return SerialIO(wTmpa).sendwaitbyte(wTmpb, wTmpc).ToString
 
-                Case 519            'UIC_IO_COM_SENDWAITWORD
+                Case tCOMSENDWAITWORD            'UIC_IO_COM_SENDWAITWORD
                     'Int, Timeout
                     Dim wTmpa As Integer
                     Dim wTmpb As String
@@ -539,7 +539,7 @@ Partial Module Engine
             tcodeinc = curprog.getcodeinc
             Select Case tcodeinc
 
-                Case 0
+                Case tcomendargs
                     If (changes = 1) Then
                         ' Buffer sizes are only pushed to the port here, once the 0 terminator is
                         ' reached. A script whose list ends on an unknown code exits through Case
@@ -548,23 +548,23 @@ Partial Module Engine
                     End If
                     Exit Sub
 
-                Case 1
+                Case tcomsetrxbuffer
                     tInbuffer = getvalue(curprog, 0)
                     SerialIO(comport).rxbuffer = tInbuffer
                     changes = 1
 
-                Case 2
+                Case tcomsettxbuffer
                     tOutbuffer = getvalue(curprog, 0)
                     SerialIO(comport).txbuffer = tOutbuffer
                     changes = 1
 
-                Case 3
+                Case tcomsetpriority
                     tPriority = getvalue(curprog, 0)
                     ' Priority is stored without setting changes, so it alone never triggers
                     ' uptdatebuffers.
                     SerialIO(comport).Priority = tPriority
 
-                Case 4
+                Case tcomsettimeout
                     tTimeout = getvalue(curprog, 0)
                     SerialIO(comport).Timeout = tTimeout
                     ' Unlike the buffer sizes, the timeout is applied to the port right away.
@@ -620,7 +620,7 @@ procerror:
             tcodeinc = curprog.getcodeinc
             Select Case tcodeinc
 
-                Case 0
+                Case tcomendargs
                     'set
                     SerialIO(comport).CommPort = tportnumber
                     ' Settings are applied in a fixed order: stop bits, data bits, parity, then
@@ -648,22 +648,22 @@ procerror:
                         Return 0
                     End If
 
-                Case 1
+                Case tcomsetport
                     tportnumber = getvalue(curprog, 0)
 
-                Case 2
+                Case tcomsetbaud
                     'baud
                     tBaudrate = getvalue(curprog, 0)
 
-                Case 3
+                Case tcomsetbits
                     'databits
                     tDatabits = getvalue(curprog, 0)
 
-                Case 4
+                Case tcomsetparity
                     'parity
                     tParity = getvalue(curprog, 0)
 
-                Case 5
+                Case tcomsetstop
                     'stop bits
                     tStopbits = getfloatvalue(curprog, 0)
 
@@ -694,7 +694,7 @@ procerror:
         Dim tcodeinc As Integer = curprog.getcodeinc 'get parm from thisindex
 
         Dim tvar As Integer
-        Dim tportnumber As Integer
+        Dim streamid As Integer
         Dim SR As StreamReader
         Dim SR2 As StreamReader
         Dim i As Integer
@@ -718,21 +718,21 @@ procerror:
         Dim tdefaultname As String
 
         Select Case tcodeinc
-            Case 623 'read file line
+            Case tFILEREADLINE 'read file line
                 'Cmd, Keep open command, should be open with a file name, if not error
 
-                tportnumber = curprog.getcodeinc
+                streamid = curprog.getcodeinc
                 ' An empty slot gives "" instead of raising an error.
-                If (FileIO(tportnumber) Is Nothing) Then
+                If (FileIO(streamid) Is Nothing) Then
                     Return ""
                 End If
 
-                If FileIO(tportnumber).Status = 1 Then 'ready to read
+                If FileIO(streamid).Status = 1 Then 'ready to read
                     Try
                         ' The file number is the next inline code, not an evaluated value. At end
                         ' of file ReadLine gives Nothing, and a failed read also leaves tstr as
                         ' Nothing.
-                        tstr = FileIO(tportnumber).SR.ReadLine
+                        tstr = FileIO(streamid).SR.ReadLine
                     Catch
 
                     End Try
@@ -742,7 +742,7 @@ procerror:
                 End If
 
 
-            Case 637 'file button
+            Case tFILEDIALOG 'file button
                 'mode, initial directory, title, file name
                 tflag = 0
                 tmode = getvalue(curprog, 0)
@@ -788,7 +788,7 @@ procerror:
 
                 Return "-1"
 
-            Case 629 'read about
+            Case tFILEQUICKLOAD 'read about
                 'Str, fname
                 tstr = getstringvalue(curprog, 0)
                 tstr = procpath(tstr)
@@ -816,7 +816,7 @@ procerror:
 
                 Return rstr
 
-            Case 641 'read file 'calendar
+            Case tFILEQUICKLOADALL 'read file 'calendar
                 'str, fname
                 tstr = getstringvalue(curprog, 0)
                 tstr = procpath(tstr)
@@ -843,10 +843,10 @@ procerror:
 
                 Return rstr
 
-            Case 635 'read 'histmgr
+            Case tFILEREADFILE 'read 'histmgr
                 'File cmd, keep open command, always should be open with a file name, if not error
-                tportnumber = curprog.getcodeinc 'get file number
-                If (FileIO(tportnumber) Is Nothing) Then
+                streamid = curprog.getcodeinc 'get file number
+                If (FileIO(streamid) Is Nothing) Then
                     ' In this String function -1 becomes "-1", which separates an empty slot from
                     ' the "" given for other statuses.
                     Return -1
@@ -854,9 +854,9 @@ procerror:
 
                 ' Status 1 is a text reader and status 3 a binary reader. Any other status gives
                 ' "".
-                If FileIO(tportnumber).Status = 1 Then 'ready to read
+                If FileIO(streamid).Status = 1 Then 'ready to read
                     Try
-                        rstr = FileIO(tportnumber).SR.ReadToEnd
+                        rstr = FileIO(streamid).SR.ReadToEnd
                     Catch
 
                     End Try
@@ -864,10 +864,10 @@ procerror:
                     Return rstr
                 End If
 
-                If FileIO(tportnumber).Status = 3 Then
+                If FileIO(streamid).Status = 3 Then
                     'read binary
 
-                    tlen = FileIO(tportnumber).BR.BaseStream.Length
+                    tlen = FileIO(streamid).BR.BaseStream.Length
                     ' A zero length file returns "" before allocating.
                     If (tlen = 0) Then
                         Return ""
@@ -876,7 +876,7 @@ procerror:
                     ' left from the current position, and only those are used.
                     ReDim tbyte(tlen)
                     Try
-                        tbytesread = FileIO(tportnumber).BR.Read(tbyte, 0, tlen).ToString
+                        tbytesread = FileIO(streamid).BR.Read(tbyte, 0, tlen)
                         rstr = ""
                         tstrBuild = New System.Text.StringBuilder
                         For i = 0 To tbytesread - 1
@@ -893,17 +893,17 @@ procerror:
 
                 Return ""
 
-            Case 645 'current directory
+            Case tFOLDERCURRENT 'current directory
 
                 Try
-                    tstr = System.IO.Directory.GetCurrentDirectory.ToString
+                    tstr = System.IO.Directory.GetCurrentDirectory
                 Catch
                     ' Any failure gives "" rather than "-1".
                     tstr = ""
                 End Try
                 Return tstr
 
-            Case 638 'Get file Information     'propgmgr
+            Case tFILEINFO 'Get file Information     'propgmgr
 
                 tstr = getstringvalue(curprog, 0) 'file name/path
                 tvar = getvalue(curprog, 0) 'file mode
@@ -965,7 +965,7 @@ procerror:
                 End Try
                 Return tstr
 
-            Case 646 'Get folder Information            'propgmgr
+            Case tFOLDERINFO 'Get folder Information            'propgmgr
 
                 tstr = getstringvalue(curprog, 0) 'dir name/path
                 tvar = getvalue(curprog, 0) 'folder mode
@@ -1075,14 +1075,14 @@ procerror:
                 End Try
                 Return tstr
 
-            Case 647 'get embedded resource
+            Case tFILELOADRESOURCE 'get embedded resource
                 'assembly name, fname
 
                 Dim tassemblyfullname As String
-                Dim tAssembly_Name As String
+                Dim tresourcefile As String
 
                 tassemblyfullname = getstringvalue(curprog, 0)
-                tAssembly_Name = getstringvalue(curprog, 0)
+                tresourcefile = getstringvalue(curprog, 0)
 
                 Dim casembly As [System].Reflection.Assembly
                 Dim stmResources As Stream
@@ -1095,7 +1095,7 @@ procerror:
                     ' Manifest resource names are the assembly's simple name, a dot, then the
                     ' given name. For example simple name MyLib and "data.txt" gives
                     ' "MyLib.data.txt".
-                    ResourceName = casembly.GetName.Name.ToString & "." & tAssembly_Name
+                    ResourceName = casembly.GetName.Name & "." & tresourcefile
                     stmResources = Assembly.Load(tassemblyfullname).GetManifestResourceStream(ResourceName)
 
                     If (stmResources Is Nothing) Then

@@ -16,7 +16,7 @@ Partial Module Engine
         Dim ch As Byte
         tint = curprog.getcodeinc
         Select Case tint
-            Case 620    'fopen
+            Case tFILEOPEN    'fopen
                 ' Operands come as stream id, path, then mode. Reordering these reads shifts every
                 ' later operand.
                 Dim streamid As Integer = curprog.getcodeinc
@@ -29,16 +29,16 @@ Partial Module Engine
                 If FileIO(streamid).Status > 0 Then Return 1
 
                 Select Case amode
-                    Case 0  'open for read
+                    Case tFileModeOpen  'open for read
                         Try
                             FileIO(streamid).SR = System.IO.File.OpenText(str1)
                             FileIO(streamid).Status = 1
-                            runfile2 = CInt("1")
+                            runfile2 = 1
                         Catch
                             runfile2 = 0
                         End Try
 
-                    Case 1  'open for write(new file)
+                    Case tFileModeCreate  'open for write(new file)
                         Try
                             FileIO(streamid).SW = System.IO.File.CreateText(str1)
                             FileIO(streamid).Status = 2
@@ -46,7 +46,7 @@ Partial Module Engine
                         Catch
                             runfile2 = 0
                         End Try
-                    Case 2  'open for write(append)
+                    Case tFileModeAppend  'open for write(append)
                         Try
                             FileIO(streamid).SW = System.IO.File.AppendText(str1)
                             FileIO(streamid).Status = 2
@@ -54,11 +54,11 @@ Partial Module Engine
                         Catch
                             runfile2 = 0
                         End Try
-                    Case 3  'read binary
+                    Case tFileModeRead  'read binary
                         'do nothing
-                    Case 4  'write binary
+                    Case tFileModeWrite  'write binary
                         'do nothing
-                    Case 5  'read-write in non-destructive mode (BROKEN???)
+                    Case tFileModeBinaryOpen  'read-write in non-destructive mode (BROKEN???)
                         Try
                             FileIO(streamid).ST = System.IO.File.Open(str1, System.IO.FileMode.Open)
                             FileIO(streamid).BR = New BinaryReader(FileIO(streamid).ST)
@@ -68,7 +68,7 @@ Partial Module Engine
                         Catch
                             runfile2 = 0
                         End Try
-                    Case 6  'create RW file (destructive)
+                    Case tFileModeBinaryCreate  'create RW file (destructive)
                         Try
                             FileIO(streamid).ST = System.IO.File.Open(str1, System.IO.FileMode.Create)
                             ' Reader and writer share ST, so every read or write moves one common
@@ -80,7 +80,7 @@ Partial Module Engine
                         Catch
                             runfile2 = 0
                         End Try
-                    Case 7  'open RW file in append mode
+                    Case tFileModeBinaryAppend  'open RW file in append mode
                         Try
                             FileIO(streamid).ST = System.IO.File.Open(str1, System.IO.FileMode.OpenOrCreate)
                             FileIO(streamid).ST.Seek(0, SeekOrigin.End)
@@ -92,7 +92,7 @@ Partial Module Engine
                             runfile2 = 0
                         End Try
                 End Select
-            Case 621    'fclose
+            Case tFILECLOSE    'fclose
                 Dim streamid As Integer = curprog.getcodeinc
 
                 If FileIO(streamid) Is Nothing Then
@@ -124,7 +124,7 @@ Partial Module Engine
                 ' Cleared whatever happened above, so the slot can be opened again.
                 FileIO(streamid).Status = 0
                 Return 1
-            Case 622    'fwrite
+            Case tFILEWRITELINE    'fwrite
                 Dim streamid As Integer = curprog.getcodeinc
                 Dim outstr As String = getstringvalue(curprog, 0)
 
@@ -141,7 +141,7 @@ Partial Module Engine
                 ' Returns 1 whenever the slot exists, even if it is not open for writing or the
                 ' write failed.
                 Return 1
-            Case 624    'feof
+            Case tFILEEOF    'feof
                 Dim streamid As Integer = curprog.getcodeinc
                 Dim t As Integer
 
@@ -170,24 +170,21 @@ Partial Module Engine
                     Return 0
                 End If
 
-            Case 625    'fpeek
+            Case tFILEPEEK    'fpeek
                 Dim streamid As Integer = curprog.getcodeinc
-                Dim t As Integer
 
                 If FileIO(streamid) Is Nothing Then
                     Return -1
                 End If
                 If FileIO(streamid).Status = 1 Then
                     ' Peek returns the next character code without consuming it, or -1 at end.
-                    t = FileIO(streamid).SR.Peek
-                    Return t
+                    Return FileIO(streamid).SR.Peek
                 End If
                 If FileIO(streamid).Status = 3 Then
-                    t = FileIO(streamid).BR.PeekChar
-                    Return t
+                    Return FileIO(streamid).BR.PeekChar
                 End If
                 Return -1
-            Case 626    'fseek
+            Case tFILESEEK    'fseek
                 Dim streamid As Integer = curprog.getcodeinc
                 Dim loc As Integer = getvalue(curprog, 0)
 
@@ -206,7 +203,7 @@ Partial Module Engine
                 End If
                 ' Always 0, whatever the status.
                 Return 0
-            Case 627    'fread
+            Case tFILEREAD    'fread
                 Dim streamid As Integer = curprog.getcodeinc
                 Dim t As Integer
 
@@ -232,7 +229,7 @@ Partial Module Engine
                     Return t
                 End If
                 Return -1
-            Case 628    'fwriteb
+            Case tFILEWRITE    'fwriteb
                 Dim streamid As Integer = curprog.getcodeinc
                 Dim outstr As String = getstringvalue(curprog, 0)
 
@@ -264,7 +261,7 @@ Partial Module Engine
                 End If
                 Return 0
             ' Same body as fwriteb: no line terminator is appended here.
-            Case 636    'fwriteln
+            Case tFILEWRITEFILE    'fwriteln
                 Dim streamid As Integer = curprog.getcodeinc
                 Dim outstr As String = getstringvalue(curprog, 0)
 
@@ -291,16 +288,16 @@ Partial Module Engine
                 End If
                 Return 0
 
-            Case 630    'savestring
+            Case tFILEQUICKSAVE    'savestring
                 Dim s As String = getstringvalue(curprog, 0) 'file name to save to
                 Dim outstr As String 'string to output (text data)
-                Dim SR As System.IO.StreamWriter
+                Dim SW As System.IO.StreamWriter
                 s = procpath(s)
                 outstr = getstringvalue(curprog, 0)
 
                 Try
                     ' CreateText replaces any existing content.
-                    SR = System.IO.File.CreateText(s)
+                    SW = System.IO.File.CreateText(s)
                 Catch
                     runfile2 = 0
                     Exit Function
@@ -308,78 +305,78 @@ Partial Module Engine
 
                 Try
                     ' WriteLine appends a newline. savestringb writes the text without one.
-                    SR.WriteLine(outstr)
+                    SW.WriteLine(outstr)
                 Catch
-                    SR.Close()
+                    SW.Close()
                     runfile2 = 0
                     Exit Function
                 End Try
 
                 Try
-                    SR.Flush()
-                    SR.Close()
+                    SW.Flush()
+                    SW.Close()
                 Catch
                 End Try
                 Return 1
 
-            Case 640    'savestringb
+            Case tFILEQUICKSAVEALL    'savestringb
                 Dim s As String = getstringvalue(curprog, 0) 'file name to save to
                 Dim outstr As String 'string to output (text data)
-                Dim SR As System.IO.StreamWriter
+                Dim SW As System.IO.StreamWriter
                 s = procpath(s)
                 outstr = getstringvalue(curprog, 0)
 
                 Try
-                    SR = System.IO.File.CreateText(s)
+                    SW = System.IO.File.CreateText(s)
                 Catch
                     runfile2 = 0
                     Exit Function
                 End Try
 
                 Try
-                    SR.Write(outstr)
+                    SW.Write(outstr)
                 Catch
-                    SR.Close()
+                    SW.Close()
                     runfile2 = 0
                     Exit Function
                 End Try
 
                 Try
-                    SR.Flush()
-                    SR.Close()
+                    SW.Flush()
+                    SW.Close()
                 Catch
                 End Try
                 Return 1
 
-            Case 631    'appendstring
+            Case tFILEQUICKADD    'appendstring
                 Dim s As String = getstringvalue(curprog, 0) 'file name to save to
                 Dim outstr As String 'string to output (text data)
-                Dim SR As System.IO.StreamWriter
+                Dim SW As System.IO.StreamWriter
                 s = procpath(s)
                 outstr = getstringvalue(curprog, 0)
 
                 Try
-                    SR = System.IO.File.AppendText(s)
+                    SW = System.IO.File.AppendText(s)
                 Catch
                     runfile2 = 0
                     Exit Function
                 End Try
 
                 Try
-                    SR.WriteLine(outstr)
+                    SW.WriteLine(outstr)
                 Catch
-                    SR.Close()
+                    SW.Close()
                     runfile2 = 0
                     Exit Function
                 End Try
 
                 Try
-                    SR.Flush()
-                    SR.Close()
+                    SW.Flush()
+                    SW.Close()
                 Catch
                 End Try
                 Return 1
-            Case 632    'deletefile
+            Case tFILEDELETE    'deletefile
                 Dim s As String = getstringvalue(curprog, 0) 'file name to delete
                 s = procpath(s)
                 Try
@@ -391,7 +388,7 @@ Partial Module Engine
                     Exit Function
                 End Try
                 Return 1
-            Case 633    'renamefile
+            Case tFILEMOVE    'renamefile
                 Dim s As String = getstringvalue(curprog, 0)
                 s = procpath(s)
                 Dim t As String = getstringvalue(curprog, 0)
@@ -404,7 +401,7 @@ Partial Module Engine
                     Exit Function
                 End Try
                 Return 1
-            Case 634    'copyfile
+            Case tFILECOPY    'copyfile
                 Dim s As String = getstringvalue(curprog, 0)
                 s = procpath(s)
                 Dim t As String = getstringvalue(curprog, 0)
@@ -417,7 +414,7 @@ Partial Module Engine
                     Exit Function
                 End Try
                 Return 1
-            Case 639    'fposition
+            Case tFILEPOS    'fposition
                 Dim streamid As Integer = curprog.getcodeinc
                 Dim t As Integer
 
@@ -434,7 +431,7 @@ Partial Module Engine
                 Else : t = -1
                 End If
                 Return t
-            Case 642    'delfolder
+            Case tFOLDERDELETE    'delfolder
                 Dim s As String = getstringvalue(curprog, 0) 'folder to delete
                 s = procpath(s)
                 Try
@@ -446,14 +443,12 @@ Partial Module Engine
                 End Try
                 Return 1
 
-            Case 643    'makefolder
+            Case tFOLDERCREATE    'makefolder
                 Dim s As String = getstringvalue(curprog, 0) 'folder to create
                 s = procpath(s)
                 Try
-                    Dim D As System.IO.DirectoryInfo
                     ' CreateDirectory succeeds on an existing folder, so that also returns 1.
-                    D = System.IO.Directory.CreateDirectory(s)
-                    If Not (D.Exists) Then
+                    If Not (System.IO.Directory.CreateDirectory(s).Exists) Then
                         runfile2 = 0
                         Exit Function
                     End If
@@ -462,7 +457,7 @@ Partial Module Engine
                     Exit Function
                 End Try
                 Return 1
-            Case 644    'changefolder
+            Case tFOLDERCHANGE    'changefolder
                 Dim s As String = getstringvalue(curprog, 0) 'folder to chdir to
                 s = procpath(s)
                 Try
@@ -576,7 +571,6 @@ Partial Module Engine
         Dim s As String
         Dim src As Integer
         Dim sub1 As String
-        Dim t As Integer
         s = getstringvalue(curprog, 0)
         src = getvalue(curprog, 0)
         sub1 = getstringvalue(curprog, 0)
@@ -584,8 +578,7 @@ Partial Module Engine
         Try
             ' Result is 1-based, 0 when not found. An empty sub1 returns src, and a src below 1
             ' throws.
-            t = InStr(src, s, sub1, CompareMethod.Binary)
-            Return t
+            Return InStr(src, s, sub1, CompareMethod.Binary)
         Catch
             ' False converts to 0, the same value as not found.
             Return False
@@ -624,8 +617,7 @@ Partial Module Engine
         End Try
     End Function
     Public Function runlen(ByVal curprog As EngineObj.progdef) As Integer
-        Dim t As String = getstringvalue(curprog, 0)
-        runlen = t.Length
+        runlen = getstringvalue(curprog, 0).Length
     End Function
     Public Function runendswith(ByVal curprog As EngineObj.progdef) As Integer
         Dim s As String
@@ -684,16 +676,12 @@ Partial Module Engine
         Return word
     End Function
     Public Function cvthttp(ByVal tstr As String) As String
-        Dim outstr As String
         Dim tint As Integer
         Dim sp As Integer
-        Dim tspace As Integer
         Dim vl As String
-        outstr = ""
         Dim s1 As Text.StringBuilder
         s1 = New Text.StringBuilder
-        tspace = 1
-        For sp = tspace To Len(tstr)
+        For sp = 1 To Len(tstr)
             tint = Asc(Mid$(tstr, sp, 1))
             If tint = 43 Then tint = 32
             If tint = 37 Then
@@ -711,8 +699,7 @@ Partial Module Engine
             ' therefore come out as separate characters, not one decoded character.
             s1.Append(Chr(tint))
         Next
-        outstr = s1.ToString
-        Return outstr
+        Return s1.ToString
     End Function
     Public Function runtrim(ByVal curprog As EngineObj.progdef, ByVal mode As Integer) As String
         Dim s As String
