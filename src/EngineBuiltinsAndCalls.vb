@@ -29,11 +29,11 @@ Partial Module Engine
                 Return String.Concat(s)
             Case 1
                 Dim s(4) As String
-                s(0) = Format(Now.Hour, "00").ToString
+                s(0) = Format(Now.Hour, "00")
                 s(1) = ":"
-                s(2) = Format(Now.Minute, "00").ToString
+                s(2) = Format(Now.Minute, "00")
                 s(3) = ":"
-                s(4) = Format(Now.Second, "00").ToString
+                s(4) = Format(Now.Second, "00")
                 Return String.Concat(s)
             Case 2
                 Return System.DateTime.UtcNow.ToString
@@ -71,28 +71,28 @@ Partial Module Engine
                 Return String.Concat(s)
             Case 1
                 Dim s(4) As String
-                s(0) = Format(Now.Year, "0000").ToString
+                s(0) = Format(Now.Year, "0000")
                 s(1) = "-"
-                s(2) = Format(Now.Month, "00").ToString
+                s(2) = Format(Now.Month, "00")
                 s(3) = "-"
-                s(4) = Format(Now.Day, "00").ToString
+                s(4) = Format(Now.Day, "00")
                 Return String.Concat(s)
             Case 2
                 Dim s(4) As String
-                s(0) = Format(Now.Month, "00").ToString
+                s(0) = Format(Now.Month, "00")
                 s(1) = "/"
-                s(2) = Format(Now.Day, "00").ToString
+                s(2) = Format(Now.Day, "00")
                 s(3) = "/"
                 ' Two-digit year: the year minus 2000, formatted "00".
-                s(4) = Format(Now.Year - 2000, "00").ToString
+                s(4) = Format(Now.Year - 2000, "00")
                 Return String.Concat(s)
             Case 3
                 Dim s(4) As String
-                s(0) = Format(Now.Month, "00").ToString
+                s(0) = Format(Now.Month, "00")
                 s(1) = "/"
-                s(2) = Format(Now.Day, "00").ToString
+                s(2) = Format(Now.Day, "00")
                 s(3) = "/"
-                s(4) = Format(Now.Year, "0000").ToString
+                s(4) = Format(Now.Year, "0000")
                 Return String.Concat(s)
             Case 4
                 Return Now.Year.ToString
@@ -253,13 +253,11 @@ Partial Module Engine
 
     Public Function runrandom(ByVal curprog As EngineObj.progdef) As Integer
         Dim minvarb, maxvarb As Integer
-        Dim resultvarb As Integer
-        minvarb = CInt(getvalue(curprog, 0))
-        maxvarb = CInt(getvalue(curprog, 0))
+        minvarb = getvalue(curprog, 0)
+        maxvarb = getvalue(curprog, 0)
         ' Next excludes its upper bound, hence max + 1, so 1 and 6 give 1 to 6. A min greater than
         ' max + 1 throws. ZeusRandom must be set before the first call.
-        resultvarb = ZeusRandom.Next(CInt(minvarb), CInt(maxvarb + 1))
-        Return resultvarb
+        Return ZeusRandom.Next(minvarb, maxvarb + 1)
     End Function
 
     Public Sub runpause(ByVal curprog As EngineObj.progdef)
@@ -268,12 +266,12 @@ Partial Module Engine
         Dim t As Integer
         Dim n As Integer
         ' Ticks are 100 ns, so dividing by 10000 gives milliseconds since globaltics.
-        tmptime = (Now.Ticks - globaltics) / 10000
+        tmptime = (Now.Ticks - globaltics) / TimeSpan.TicksPerMillisecond
         t2 = CInt(tmptime)
         t = getvalue(curprog, 0)
         While 1
             If StopEngine = 1 Then Exit Sub
-            tmptime = (Now.Ticks - globaltics) / 10000
+            tmptime = (Now.Ticks - globaltics) / TimeSpan.TicksPerMillisecond
             n = CInt(tmptime)
             ' Exits once strictly more than t ms have passed since the call.
             If n - t2 > t Then Exit Sub
@@ -288,52 +286,44 @@ Partial Module Engine
     Public Function rungettics(ByVal curprog As EngineObj.progdef) As Integer
         Dim tmptime As Long
 
-        tmptime = (Now.Ticks - globaltics) / 10000
+        tmptime = (Now.Ticks - globaltics) / TimeSpan.TicksPerMillisecond
 
-        Dim t As Integer
-        t = CInt(tmptime)
-        Return t
+        Return CInt(tmptime)
     End Function
 
     Public Sub runarrayget(ByVal curprog As EngineObj.progdef)
-        Dim labelnum As Integer
-        Dim varb As Integer
+        Dim baseindex As Integer
         Dim who As Integer
         Dim what As Integer
         ' Arguments are the base variable index (an inline word), the index expression, then the
         ' target variable. Reads int variable base + index.
-        labelnum = curprog.getcodeinc
+        baseindex = curprog.getcodeinc
         who = getvalue(curprog, 0)
         what = curprog.getcodeinc
-        varb = curprog.getintvarbvalue(labelnum + who)
-        curprog.setintvarbvalue(what, varb)
+        curprog.setintvarbvalue(what, curprog.getintvarbvalue(baseindex + who))
     End Sub
 
     Public Sub runarrayset(ByVal curprog As EngineObj.progdef)
-        Dim labelnum As Integer
+        Dim baseindex As Integer
         Dim what As Integer
         Dim varb As Integer
-        labelnum = curprog.getcodeinc
+        baseindex = curprog.getcodeinc
         what = getvalue(curprog, 0)
         varb = getvalue(curprog, 0)
         ' Stores into int variable base + index.
-        curprog.setintvarbvalue(labelnum + what, varb)
+        curprog.setintvarbvalue(baseindex + what, varb)
     End Sub
 
     Public Function rungetlabel(ByVal curprog As EngineObj.progdef) As Integer
-        Dim labelnum As Integer
-        labelnum = curprog.getcodeinc
-        Return labelnum
+        Return curprog.getcodeinc
     End Function
 
     Public Function runpeek(ByVal curprog As EngineObj.progdef) As Integer
         Dim who As Integer
-        Dim what As Integer
         who = getvalue(curprog, 0)
         ' Reads the program's own code words. runpoke writes them, so a script can change its own
         ' code.
-        what = progdata.code(who)
-        Return what
+        Return progdata.code(who)
     End Function
 
     ''' <summary>
@@ -459,7 +449,7 @@ Partial Module Engine
         ' "c"; index 5 gives notfound.
         For scount = 0 To count
             v = getstringvalue(curprog, 0)
-            If curprog.cmdstat = 10 Then
+            If curprog.cmdstat = Tokens.plcode Then
                 If count > scount Then
                     curprog.codepos = cinc
                     Return notfound
@@ -474,14 +464,14 @@ Partial Module Engine
     Public Function runstrlookdown(ByVal curprog As EngineObj.progdef) As Integer
         Dim ifnotfound As Integer
         Dim qualifier As Integer
-        Dim works As Integer
+        Dim whichone As Integer
         Dim lookfor As String, thisone As String
-        Dim count As Integer
+        Dim endpos As Integer
         ifnotfound = getvalue(curprog, 0)
         qualifier = getvalue(curprog, 0)
         lookfor = getstringvalue(curprog, 0)
-        count = curprog.getcodeinc
-        works = 0
+        endpos = curprog.getcodeinc
+        whichone = 0
         While 1
             thisone = getstringvalue(curprog, 0)
             ' qualifier: 0 equal, 1 equal ignoring case, 2 entry inside lookfor, 3 the same
@@ -492,42 +482,42 @@ Partial Module Engine
             Select Case qualifier
                 Case 0
                     If thisone = lookfor Then
-                        curprog.codepos = count
-                        Return works
+                        curprog.codepos = endpos
+                        Return whichone
                     End If
                 Case 1
                     If thisone.ToLower = lookfor.ToLower Then
-                        curprog.codepos = count
-                        Return works
+                        curprog.codepos = endpos
+                        Return whichone
                     End If
                 Case 2
                     If InStr(lookfor, thisone) > 0 Then
-                        curprog.codepos = count
-                        Return works
+                        curprog.codepos = endpos
+                        Return whichone
                     End If
                 Case 3
                     If InStr(lookfor.ToLower, thisone.ToLower) > 0 Then
-                        curprog.codepos = count
-                        Return works
+                        curprog.codepos = endpos
+                        Return whichone
                     End If
                 Case 4
                     If InStr(thisone, lookfor) > 0 Then
-                        curprog.codepos = count
-                        Return works
+                        curprog.codepos = endpos
+                        Return whichone
                     End If
                 Case 5
                     If InStr(thisone.ToLower, lookfor.ToLower) > 0 Then
-                        curprog.codepos = count
-                        Return works
+                        curprog.codepos = endpos
+                        Return whichone
                     End If
             End Select
-            ' The match test comes before the end test, so the last entry can still match. works
+            ' The match test comes before the end test, so the last entry can still match. whichone
             ' is the zero-based index of the match.
-            If curprog.cmdstat = 10 Then
-                curprog.codepos = count
+            If curprog.cmdstat = Tokens.plcode Then
+                curprog.codepos = endpos
                 Return ifnotfound
             End If
-            works = works + 1
+            whichone = whichone + 1
         End While
 
     End Function
@@ -536,15 +526,15 @@ Partial Module Engine
 
         Dim code As Integer
         Dim varb As Integer
-        Dim vardiff As Integer
+        Dim endpos As Integer
         Dim sdata As String
         Dim vtoget As Integer
         Dim ddata As Single
         code = curprog.getcodeinc
         varb = curprog.getcodeinc
-        vardiff = curprog.getcodeinc
+        endpos = curprog.getcodeinc
         ' Assigns consecutive variables of one type, starting at varb, until the read position
-        ' reaches vardiff. The value list must end exactly at vardiff. code 1 is int, 2 float, 3
+        ' reaches endpos. The value list must end exactly at endpos. code 1 is int, 2 float, 3
         ' string. Example: varb 5 with three values sets variables 5, 6 and 7.
         Do
             Select Case code
@@ -558,7 +548,7 @@ Partial Module Engine
                     sdata = getstringvalue(curprog, 0)
                     curprog.setstringvarbvalue(varb, sdata)
             End Select
-            If curprog.codepos = vardiff Then Exit Do
+            If curprog.codepos = endpos Then Exit Do
             varb = varb + 1
         Loop
 
@@ -576,7 +566,7 @@ Partial Module Engine
         cinc = curprog.getcodeinc
         For scount = 0 To count
             v = getvalue(curprog, 0)
-            If curprog.cmdstat = 10 Then
+            If curprog.cmdstat = Tokens.plcode Then
                 If count > scount Then
                     curprog.codepos = cinc
                     Return notfound
@@ -591,10 +581,10 @@ Partial Module Engine
         Dim ifnotfound As Integer
         Dim whichone As Integer
         Dim lookfor As Integer, low As Integer, high As Integer
-        Dim count As Integer
+        Dim endpos As Integer
         ifnotfound = getvalue(curprog, 0)
         lookfor = getvalue(curprog, 0)
-        count = curprog.getcodeinc
+        endpos = curprog.getcodeinc
         whichone = 0
         While 1
             low = getvalue(curprog, 0)
@@ -602,11 +592,11 @@ Partial Module Engine
             ' Ranges are inclusive at both ends. Example: ranges 0-9 and 10-19 with lookfor 12
             ' return 1.
             If lookfor >= low And lookfor <= high Then
-                curprog.codepos = count
+                curprog.codepos = endpos
                 Return whichone
             End If
-            If curprog.cmdstat = 10 Then
-                curprog.codepos = count
+            If curprog.cmdstat = Tokens.plcode Then
+                curprog.codepos = endpos
                 Return ifnotfound
             End If
             whichone = whichone + 1
@@ -619,19 +609,19 @@ Partial Module Engine
         Dim whichone As Integer
         Dim lookfor As Integer
         Dim varb As Integer
-        Dim count As Integer
+        Dim endpos As Integer
         ifnotfound = getvalue(curprog, 0)
         lookfor = getvalue(curprog, 0)
-        count = curprog.getcodeinc
+        endpos = curprog.getcodeinc
         whichone = 0
         While 1
             varb = getvalue(curprog, 0)
             If varb = lookfor Then
-                curprog.codepos = count
+                curprog.codepos = endpos
                 Return whichone
             End If
-            If curprog.cmdstat = 10 Then
-                curprog.codepos = count
+            If curprog.cmdstat = Tokens.plcode Then
+                curprog.codepos = endpos
                 Return ifnotfound
             End If
             whichone = whichone + 1
@@ -640,29 +630,27 @@ Partial Module Engine
     End Function
 
     ''' <summary>
-    ''' Jump table. data is a zero-based entry index, count is the position after the table, and
+    ''' Jump table. data is a zero-based entry index, endpos is the position after the table, and
     ''' each entry holds a target address. A negative or too-large index continues after the table.
-    ''' Example: table at 100, count 103: data 1 reads code(101) and jumps there; data 3 gives 103,
+    ''' Example: table at 100, endpos 103: data 1 reads code(101) and jumps there; data 3 gives 103,
     ''' so there is no jump.
     ''' </summary>
     Public Sub runbranch(ByVal curprog As EngineObj.progdef)
-        Dim tidyup As Integer
         Dim data As Integer
         Dim branchto As Integer
-        Dim count As Integer
+        Dim endpos As Integer
         data = getvalue(curprog, 0)
-        count = curprog.getcodeinc
+        endpos = curprog.getcodeinc
         If data < 0 Then
-            curprog.codepos = count
+            curprog.codepos = endpos
             Exit Sub
         End If
         branchto = curprog.codepos + data
-        If branchto >= count Then
-            curprog.codepos = count
+        If branchto >= endpos Then
+            curprog.codepos = endpos
         Else
             curprog.codepos = branchto
-            tidyup = curprog.getcodeinc
-            curprog.codepos = tidyup
+            curprog.codepos = curprog.getcodeinc
         End If
 
     End Sub
@@ -690,27 +678,25 @@ Partial Module Engine
     End Sub
 
     Public Sub runongosub(ByVal curprog As EngineObj.progdef)
-        Dim tidyup As Integer
         Dim data As Integer
         Dim branchto As Integer
-        Dim count As Integer
+        Dim endpos As Integer
         data = getvalue(curprog, 0)
-        count = curprog.getcodeinc
+        endpos = curprog.getcodeinc
         If data < 0 Then
-            curprog.codepos = count
+            curprog.codepos = endpos
             Exit Sub
         End If
         branchto = curprog.codepos + data
-        If branchto >= count Then
-            curprog.codepos = count
+        If branchto >= endpos Then
+            curprog.codepos = endpos
         Else
             ' The return address pushed is the end of the table, and it is pushed only when a
             ' branch is taken.
-            curprog.gosubstack(curprog.gosubidx) = count
+            curprog.gosubstack(curprog.gosubidx) = endpos
             curprog.gosubidx += 1
             curprog.codepos = branchto
-            tidyup = curprog.getcodeinc
-            curprog.codepos = tidyup
+            curprog.codepos = curprog.getcodeinc
         End If
 
     End Sub
@@ -783,7 +769,7 @@ Partial Module Engine
     Public Function runcallfunc(ByVal curprog As EngineObj.progdef) As Integer
 
         Dim cfprog As New EngineObj.progdef
-        Dim cmds As Integer
+        Dim nextint As Integer
         Dim sdata As String
         Dim ddata As Single
         Dim varb As Integer
@@ -791,12 +777,11 @@ Partial Module Engine
         Dim lv As Integer
         Dim cl As Integer
         Dim dt As Integer
-        Dim itc As Integer
-        Dim dorun As Integer
+        Dim intinc As Integer
         Dim cpos As Integer
         Dim tmpCf As Integer
 
-        dorun = 0
+        intinc = 0
         strvarb = 0
         varb = 0
 
@@ -820,27 +805,24 @@ Partial Module Engine
             ' index 0, e.g. (int, string, int) sets int 0, string 0, int 1.
             dt = curprog.getcodeinc
             Select Case dt
-                Case 2
-                    itc = 2
+                Case tINTVARB
                     ' The argument is evaluated before CurFunction is switched, so its expression
                     ' sees the caller's setting. CurFunction is restored before the next argument
                     ' is read.
-                    cmds = getvalue(curprog, 0)
+                    nextint = getvalue(curprog, 0)
                     tmpCf = CurFunction
                     CurFunction = cpos
-                    cfprog.setintvarbvalue(dorun, cmds)
+                    cfprog.setintvarbvalue(intinc, nextint)
                     CurFunction = tmpCf
-                    dorun = dorun + 1
-                Case 19
-                    itc = 19
+                    intinc = intinc + 1
+                Case tFLOATVARB
                     ddata = getfloatvalue(curprog, 0)
                     tmpCf = CurFunction
                     CurFunction = cpos
                     cfprog.setfloatvarbvalue(varb, ddata)
                     CurFunction = tmpCf
                     varb = varb + 1
-                Case 23
-                    itc = 23
+                Case tSTRINGVARB
                     sdata = getstringvalue(curprog, 0)
                     tmpCf = CurFunction
                     CurFunction = cpos
@@ -855,7 +837,7 @@ setupdone:
         ' Per-type argument counts, e.g. two ints and one string give Passedints 2, Passedstrings
         ' 1 and Passedfloats 0.
         cfprog.Passedfloats = varb
-        cfprog.Passedints = dorun
+        cfprog.Passedints = intinc
         cfprog.Passedstrings = strvarb
 
         tmpCf = CurFunction
@@ -866,7 +848,7 @@ setupdone:
         CurFunction = tmpCf
         ' After runmain, the result is read from the callee's code at the position where it
         ' stopped.
-        Dim ret As Integer = getvalue(cfprog, 0)
+        getvalue(cfprog, 0)
 
         ' Resume the caller after the whole call and its argument list.
         curprog.codepos = cl
@@ -879,7 +861,7 @@ setupdone:
     Public Function runcallintfunc(ByVal curprog As EngineObj.progdef) As Integer
 
         Dim cfprog As New EngineObj.progdef
-        Dim cmds As Integer
+        Dim nextint As Integer
         Dim sdata As String
         Dim ddata As Single
         Dim varb As Integer
@@ -887,12 +869,11 @@ setupdone:
         Dim lv As Integer
         Dim cl As Integer
         Dim dt As Integer
-        Dim itc As Integer
-        Dim dorun As Integer
+        Dim intinc As Integer
         Dim cpos As Integer
         Dim tmpCf As Integer
 
-        dorun = 0
+        intinc = 0
         strvarb = 0
         varb = 0
 
@@ -910,24 +891,21 @@ setupdone:
 
             dt = curprog.getcodeinc
             Select Case dt
-                Case 2
-                    itc = 2
-                    cmds = getvalue(curprog, 0)
+                Case tINTVARB
+                    nextint = getvalue(curprog, 0)
                     tmpCf = CurFunction
                     CurFunction = cpos
-                    cfprog.setintvarbvalue(dorun, cmds)
+                    cfprog.setintvarbvalue(intinc, nextint)
                     CurFunction = tmpCf
-                    dorun = dorun + 1
-                Case 19
-                    itc = 19
+                    intinc = intinc + 1
+                Case tFLOATVARB
                     ddata = getfloatvalue(curprog, 0)
                     tmpCf = CurFunction
                     CurFunction = cpos
                     cfprog.setfloatvarbvalue(varb, ddata)
                     CurFunction = tmpCf
                     varb = varb + 1
-                Case 23
-                    itc = 23
+                Case tSTRINGVARB
                     sdata = getstringvalue(curprog, 0)
                     tmpCf = CurFunction
                     CurFunction = cpos
@@ -940,7 +918,7 @@ setupdone:
         Loop
 setupdone:
         cfprog.Passedfloats = varb
-        cfprog.Passedints = dorun
+        cfprog.Passedints = intinc
         cfprog.Passedstrings = strvarb
 
         tmpCf = CurFunction

@@ -7,12 +7,12 @@ Partial Module Engine
     ''' arguments.
     ''' </summary>
     Public Function runcallfloatfunc(ByVal curprog As progdef) As Single
-        Dim nextpos As progdef = New progdef
+        Dim cfprog As progdef = New progdef
         Dim nextint As Integer
         Dim nextfloat As Single
         Dim nextstring As String
         Dim oldfunc As Integer
-        Dim vartype, intinc, floatinc, stringinc, parminc, pcode, returncodepos As Integer
+        Dim intinc, floatinc, stringinc, parminc, pcode, returncodepos As Integer
         Dim intsize, floatsize, stringsize As Integer
 
         intinc = 0
@@ -22,61 +22,58 @@ Partial Module Engine
         intsize = progdata.code(pcode + 1)
         ' Storage is only grown, never shrunk, so a fresh progdef keeps its default size when that
         ' is already large enough.
-        If intsize > nextpos.intvarbsindex Then nextpos.setintsize(intsize)
+        If intsize > cfprog.intvarbsindex Then cfprog.setintsize(intsize)
         floatsize = progdata.code(pcode + 2)
-        If floatsize > nextpos.floatvarbsindex Then nextpos.setfloatsize(floatsize)
+        If floatsize > cfprog.floatvarbsindex Then cfprog.setfloatsize(floatsize)
         stringsize = progdata.code(pcode + 3)
-        If stringsize > nextpos.stringvarbsindex Then nextpos.setstringsize(stringsize)
+        If stringsize > cfprog.stringvarbsindex Then cfprog.setstringsize(stringsize)
         ' This is where the caller resumes after the call, because reading the argument list
         ' leaves codepos at a position that is not used afterwards.
         returncodepos = curprog.getcodeinc
-        nextpos.codepos = pcode
+        cfprog.codepos = pcode
         ' Arguments are read until a tag other than 2 (int), 19 (float) or 23 (string) appears.
         ' Each kind is numbered on its own, so the arguments (int, float, int) fill int slots 0
         ' and 1 and float slot 0.
         While True
             parminc = curprog.getcodeinc
             Select Case parminc
-                Case 2
-                    vartype = 2
+                Case tINTVARB
                     ' The argument is evaluated before CurFunction is switched, so it is read in
                     ' the caller's context.
                     nextint = getvalue(curprog, 0)
                     oldfunc = CurFunction
                     CurFunction = pcode
-                    nextpos.setintvarbvalue(intinc, nextint)
+                    cfprog.setintvarbvalue(intinc, nextint)
                     CurFunction = oldfunc
                     intinc = intinc + 1
-                Case 19
-                    vartype = 19
+                Case tFLOATVARB
                     nextfloat = getfloatvalue(curprog, 0)
                     oldfunc = CurFunction
                     CurFunction = pcode
-                    nextpos.setfloatvarbvalue(floatinc, nextfloat)
+                    cfprog.setfloatvarbvalue(floatinc, nextfloat)
                     CurFunction = oldfunc
                     floatinc = floatinc + 1
-                Case 23
-                    vartype = 23
+                Case tSTRINGVARB
                     nextstring = getstringvalue(curprog, 0)
                     oldfunc = CurFunction
                     CurFunction = pcode
-                    nextpos.setstringvarbvalue(stringinc, nextstring)
+                    cfprog.setstringvarbvalue(stringinc, nextstring)
                     CurFunction = oldfunc
                     stringinc = stringinc + 1
                 Case Else
                     Exit While
             End Select
         End While
-        nextpos.Passedfloats = floatinc
-        nextpos.Passedints = intinc
-        nextpos.Passedstrings = stringinc
+        cfprog.Passedfloats = floatinc
+        cfprog.Passedints = intinc
+        cfprog.Passedstrings = stringinc
         oldfunc = CurFunction
         CurFunction = pcode
-        runmain(nextpos, 0)
+        runmain(cfprog, 0)
         CurFunction = oldfunc
 
         ' The result is read from the callee's state at the position where runmain left it.
-        runcallfloatfunc = getfloatvalue(nextpos, 0)
+        runcallfloatfunc = getfloatvalue(cfprog, 0)
         curprog.codepos = returncodepos
     End Function
 
@@ -84,12 +81,12 @@ Partial Module Engine
     ''' Same calling sequence as runcallfloatfunc, but the result is read as a string.
     ''' </summary>
     Public Function runcallstringfunc(ByVal curprog As progdef) As String
-        Dim nextpos As progdef = New progdef
+        Dim cfprog As progdef = New progdef
         Dim nextint As Integer
         Dim nextfloat As Single
         Dim nextstring As String
         Dim oldfunc As Integer
-        Dim vartype, intinc, floatinc, stringinc, parminc, pcode, returncodepos As Integer
+        Dim intinc, floatinc, stringinc, parminc, pcode, returncodepos As Integer
         Dim intsize, floatsize, stringsize As Integer
 
         intinc = 0
@@ -97,53 +94,50 @@ Partial Module Engine
         floatinc = 0
         pcode = curprog.getcodeinc
         intsize = progdata.code(pcode + 1)
-        If intsize > nextpos.intvarbsindex Then nextpos.setintsize(intsize)
+        If intsize > cfprog.intvarbsindex Then cfprog.setintsize(intsize)
         floatsize = progdata.code(pcode + 2)
-        If floatsize > nextpos.floatvarbsindex Then nextpos.setfloatsize(floatsize)
+        If floatsize > cfprog.floatvarbsindex Then cfprog.setfloatsize(floatsize)
         stringsize = progdata.code(pcode + 3)
-        If stringsize > nextpos.stringvarbsindex Then nextpos.setstringsize(stringsize)
+        If stringsize > cfprog.stringvarbsindex Then cfprog.setstringsize(stringsize)
         returncodepos = curprog.getcodeinc
-        nextpos.codepos = pcode
+        cfprog.codepos = pcode
         While True
             parminc = curprog.getcodeinc
             Select Case parminc
-                Case 2
-                    vartype = 2
+                Case tINTVARB
                     nextint = getvalue(curprog, 0)
                     oldfunc = CurFunction
                     CurFunction = pcode
-                    nextpos.setintvarbvalue(intinc, nextint)
+                    cfprog.setintvarbvalue(intinc, nextint)
                     CurFunction = oldfunc
                     intinc = intinc + 1
-                Case 19
-                    vartype = 19
+                Case tFLOATVARB
                     nextfloat = getfloatvalue(curprog, 0)
                     oldfunc = CurFunction
                     CurFunction = pcode
-                    nextpos.setfloatvarbvalue(floatinc, nextfloat)
+                    cfprog.setfloatvarbvalue(floatinc, nextfloat)
                     CurFunction = oldfunc
                     floatinc = floatinc + 1
-                Case 23
-                    vartype = 23
+                Case tSTRINGVARB
                     nextstring = getstringvalue(curprog, 0)
                     oldfunc = CurFunction
                     CurFunction = pcode
-                    nextpos.setstringvarbvalue(stringinc, nextstring)
+                    cfprog.setstringvarbvalue(stringinc, nextstring)
                     CurFunction = oldfunc
                     stringinc = stringinc + 1
                 Case Else
                     Exit While
             End Select
         End While
-        nextpos.Passedfloats = floatinc
-        nextpos.Passedints = intinc
-        nextpos.Passedstrings = stringinc
+        cfprog.Passedfloats = floatinc
+        cfprog.Passedints = intinc
+        cfprog.Passedstrings = stringinc
         oldfunc = CurFunction
         CurFunction = pcode
-        runmain(nextpos, 0)
+        runmain(cfprog, 0)
         CurFunction = oldfunc
 
-        runcallstringfunc = getstringvalue(nextpos, 0)
+        runcallstringfunc = getstringvalue(cfprog, 0)
         curprog.codepos = returncodepos
     End Function
 
@@ -170,17 +164,17 @@ Partial Module Engine
             ' greater, 3 not equal, 4 less or equal, 5 greater or equal. An unknown operator
             ' counts as met.
             Select Case myopr
-                Case 0
+                Case tEQU
                     If operand1 <> operand2 Then GoTo notmet
-                Case 1
+                Case tLT
                     If operand1 >= operand2 Then GoTo notmet
-                Case 2
+                Case tGT
                     If operand1 <= operand2 Then GoTo notmet
-                Case 3
+                Case tNE
                     If operand1 = operand2 Then GoTo notmet
-                Case 4
+                Case tLTE
                     If operand1 > operand2 Then GoTo notmet
-                Case 5
+                Case tGTE
                     If operand1 < operand2 Then GoTo notmet
             End Select
             If linktype = 0 Then Exit Sub
@@ -211,17 +205,17 @@ notmet:
             operand2 = getfloatvalue(curprog, 0)
             linktype = curprog.getcodeinc
             Select Case myopr
-                Case 0
+                Case tEQU
                     If operand1 <> operand2 Then GoTo notmet
-                Case 1
+                Case tLT
                     If Not (operand1 < operand2) Then GoTo notmet
-                Case 2
+                Case tGT
                     If Not (operand1 > operand2) Then GoTo notmet
-                Case 3
+                Case tNE
                     If operand1 = operand2 Then GoTo notmet
-                Case 4
+                Case tLTE
                     If Not (operand1 <= operand2) Then GoTo notmet
-                Case 5
+                Case tGTE
                     If Not (operand1 >= operand2) Then GoTo notmet
             End Select
             If linktype = 0 Then Exit Sub
@@ -251,17 +245,17 @@ notmet:
             operand2 = getvalue(curprog, 0)
             linktype = curprog.getcodeinc
             Select Case myopr
-                Case 0
+                Case tEQU
                     If operand1 <> operand2 Then GoTo notmet
-                Case 1
+                Case tLT
                     If operand1 >= operand2 Then GoTo notmet
-                Case 2
+                Case tGT
                     If operand1 <= operand2 Then GoTo notmet
-                Case 3
+                Case tNE
                     If operand1 = operand2 Then GoTo notmet
-                Case 4
+                Case tLTE
                     If operand1 > operand2 Then GoTo notmet
-                Case 5
+                Case tGTE
                     If operand1 < operand2 Then GoTo notmet
             End Select
             If linktype = 0 Then Exit Sub

@@ -48,7 +48,7 @@ PRLP:
         i = i + 1
         Select Case currenttoken
 
-            Case 141 ' Get command line
+            Case tAPPARGS ' Get command line
                 temp1 = ""
                 ' Element 0 is the program's own path and is skipped. The remaining arguments are
                 ' joined with commas, and no arguments give an empty string.
@@ -60,61 +60,61 @@ PRLP:
                         End If
                     Next
                 End If
-            Case 135 ' Get runtime
+            Case Tokens.Runningtimer ' Get runtime
                 ' Results held in tempfloat2 are Single, so they print with about seven
                 ' significant digits. The Math results kept in tempfloat are printed at Double
                 ' precision.
                 templong = doruntimer(curprog)
                 temp1 = templong.ToString
-            Case 132 ' Read a single bit
+            Case Tokens.Bitread ' Read a single bit
                 tempint = runreadbit(curprog)
                 temp1 = tempint.ToString
-            Case 131 ' Write a single bit to a variable
+            Case Tokens.Bitwrite ' Write a single bit to a variable
                 tempint = runwritebit(curprog)
                 temp1 = tempint.ToString
-            Case 128 ' Gets data from clipboard
+            Case Tokens.CLIPGET ' Gets data from clipboard
                 temp1 = runclipget(curprog)
             ' Tokens 170, 165, 151, 41 and 44 select a sub-table: the next code word picks the
             ' function there. An unknown code skips to the next token.
-            Case 170
-                GoTo handshift2
-            Case 125 ' Increment string variable
+            Case Tokens.reg
+                GoTo REGROUTINE
+            Case Tokens.Inc ' Increment string variable
                 temp1 = runincS(curprog)
-            Case 126 ' Decrement string variable
+            Case Tokens.dec ' Decrement string variable
                 temp1 = rundecS(curprog)
-            Case 139
+            Case Tokens.tofloat
                 tempfloat2 = runtofloat(curprog)
                 temp1 = tempfloat2.ToString
-            Case 140
+            Case Tokens.fromfloat
                 tempfloat2 = runfromfloat(curprog)
                 temp1 = tempfloat2.ToString
-            Case 124 ' Get the value of a bit
+            Case Tokens.bitget ' Get the value of a bit
                 tempint = runbitget(curprog)
                 temp1 = tempint.ToString
-            Case 116 ' Keyboard status (CAPS; INS etc)
+            Case Tokens.KeyState ' Keyboard status (CAPS; INS etc)
                 tempint = runkeystate(getvalue(curprog, 0))
                 temp1 = tempint.ToString
-            Case 117 ' Keydown or not (SHIFT, CONTROL etc)
+            Case Tokens.KeyDown ' Keydown or not (SHIFT, CONTROL etc)
                 tempint = runkeydown(getvalue(curprog, 0))
                 temp1 = tempint.ToString
-            Case 165 ' Databases; sockets etc
-                GoTo handshift4
-            Case 162
+            Case tSOCK ' Databases; sockets etc
+                GoTo SocketCommands
+            Case Tokens.KRDB
                 temp1 = runKRDB(curprog)
-            Case 159
+            Case Tokens.file
                 temp1 = runfile(curprog)
-            Case 160
+            Case Tokens.file2
                 tempint = runfile2(curprog)
                 temp1 = tempint.ToString
-            Case 151
-                GoTo handshift5
-            Case 145
+            Case tGPS
+                GoTo GPSCOMMANDS
+            Case Tokens.Com
                 temp1 = runcomS(curprog)
-            Case 41
-                GoTo handshift1
-            Case 44
-                GoTo handshift
-            Case 5
+            Case tACOMMAND
+                GoTo functions
+            Case tAWCOMMAND
+                GoTo formcommands
+            Case Tokens.lval
                 temp1 = curprog.readstringliteralvalue()
             ' The tab goes after the current text, and temp2 is kept for the following items.
             Case 0 ' Ends the item with a tab
@@ -123,66 +123,66 @@ PRLP:
             Case 13
                 ConsoleWrite(curprog, temp2)
                 GoTo PRLP
-            Case 11 ' Get number of parameters passed
+            Case Tokens.imm ' Get number of parameters passed
                 ' The count is stored in the code stream itself as the next word.
                 tempint = curprog.getcodeinc()
                 temp1 = tempint.ToString
-            Case 18
+            Case Tokens.fval
                 tempfloat2 = curprog.readfloatliteralvalue()
                 temp1 = tempfloat2.ToString
-            Case 19 ' Returns Float Variable
+            Case Tokens.fvarb ' Returns Float Variable
                 tempfloat2 = curprog.readfloatvarbvalue(0)
                 temp1 = tempfloat2.ToString
-            Case 23 ' Returns String Variable
+            Case Tokens.Sval ' Returns String Variable
                 temp1 = curprog.readstringvarbvalue(0)
-            Case 2 ' Returns Integer Variable
+            Case Tokens.varb ' Returns Integer Variable
                 tempint = curprog.readintvarbvalue(0)
                 temp1 = tempint.ToString
             Case 8
                 GoTo prlp
             Case 28
                 GoTo PRLP
-            Case 36
+            Case tFORCEINTMODE
                 cmptype = 1
                 GoTo prlp
-            Case 37 ' Show decimal
+            Case tFORCEFLOATMODE ' Show decimal
                 cmptype = 0
                 GoTo prlp
-            Case 38 ' Printing ANSI characters
+            Case tFORCECHARMODE ' Printing ANSI characters
                 cmptype = 2
                 GoTo PRLP
-            Case 39
+            Case tFORCEVALMODE
                 cmptype = 3
                 GoTo PRLP
-            Case 40 ' Printing ANSI codes
+            Case tFORCEASCMODE ' Printing ANSI codes
                 cmptype = 4
                 GoTo PRLP
-            Case 43
+            Case tFORCESTRINGMODE
                 cmptype = 5
                 GoTo PRLP
-            Case 22 ' Returns Float 2D Variable
+            Case Tokens.fvarbN ' Returns Float 2D Variable
                 tempfloat2 = curprog.readfloatvarbvalue(1)
                 temp1 = tempfloat2.ToString
-            Case 21 ' Returns Integer 2D Variable
+            Case Tokens.varbN ' Returns Integer 2D Variable
                 tempint = curprog.readintvarbvalue(1)
                 temp1 = tempint.ToString
-            Case 42 ' Returns String 2D Variable
+            Case Tokens.SvarbN ' Returns String 2D Variable
                 temp1 = curprog.readstringvarbvalue(1)
-            Case 45 ' immediate byte value
+            Case Tokens.varbm ' immediate byte value
                 tempint = curprog.readintmvarbvalue()
                 temp1 = tempint.ToString
-            Case 46 ' immediate float value
+            Case Tokens.fvarbm ' immediate float value
                 tempfloat2 = curprog.readfloatmvarbvalue
                 temp1 = tempfloat2.ToString
-            Case 47 ' immediate string
+            Case Tokens.Svarbm ' immediate string
                 temp1 = curprog.readstringmvarbvalue
-            Case 70 ' User defined functions
+            Case Tokens.callintfunc ' User defined functions
                 tempint = runcallintfunc(curprog)
                 temp1 = tempint.ToString
-            Case 71 ' User defined functions
+            Case Tokens.callfloatfunc ' User defined functions
                 tempfloat2 = runcallfloatfunc(curprog)
                 temp1 = tempfloat2.ToString
-            Case 72 ' User defined functions
+            Case Tokens.callstringfunc ' User defined functions
                 temp1 = runcallstringfunc(curprog)
             Case 9 ' end of program
                 Exit Function
@@ -190,12 +190,12 @@ PRLP:
             Case 10
                 ConsoleWrite(curprog, temp2)
                 Exit Function ' end of program without newline
-            Case 35
+            Case tCRLF
                 ConsoleWrite(curprog, temp2 & vbCrLf)
                 Exit Function ' end of program with line added
             ' cmptype is set by a preceding format token (36 to 43) and applies to this one
             ' operand only. It is reset to 5, the plain string form, right after.
-            Case 33 ' running operator command - do it here
+            Case Tokens.prefixopt ' running operator command - do it here
                 Select Case cmptype
                     Case 0 'decimal
                         tempfloat2 = getfloatvalue(curprog, 0)
@@ -223,7 +223,7 @@ PRLP:
                 End Select
                 cmptype = 5
             ' Hands the built text back to the caller without writing it to the console.
-            Case 34
+            Case Tokens.cquit
                 Return temp2 ' return to caller
             Case Else
 
@@ -252,180 +252,180 @@ runpr1:
         End Select
         GoTo prlp
 
-handshift1:
+functions:
         cmdx = curprog.getcodeinc()
         Select Case cmdx
-            Case 13 ' string lookup
+            Case Tokens.strlookup ' string lookup
                 temp1 = runstrlookup(curprog)
                 GoTo runpr1
-            Case 15
+            Case Tokens.strlookdown
                 tempint = runstrlookdown(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 36 ' returns number of parameters total
+            Case tGETARGS ' returns number of parameters total
                 tempint = curprog.Passedstrings + curprog.Passedints + curprog.Passedfloats
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 37 ' returns number of integer parameters
+            Case tGETARGSINT ' returns number of integer parameters
                 temp1 = curprog.passedints.ToString
                 GoTo runpr1
-            Case 38 ' returns number of float parameters
+            Case tGETARGSFLOAT ' returns number of float parameters
                 temp1 = curprog.passedfloats.ToString
                 GoTo runpr1
-            Case 43 ' returns number of string parameters
+            Case tGETARGSSTRING ' returns number of string parameters
                 temp1 = curprog.passedstrings.ToString
                 GoTo runpr1
-            Case 42 'Added from 1.63
+            Case tFORMAT 'Added from 1.63
                 ' The number is read before the format string.
                 temp1 = Format(getfloatvalue(curprog, 0), getstringvalue(curprog, 0))
                 GoTo runpr1
-            Case 73
+            Case tABS
                 ' tempfloat2 is Single, so the Double result is rounded: 1.23456789 prints as
                 ' 1.234568.
                 tempfloat2 = Math.Abs(getfloatvalue(curprog, 0))
                 temp1 = tempfloat2.ToString
                 GoTo runpr1
-            Case 74
+            Case tACOS
                 tempfloat = Math.Acos(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 75
+            Case tASIN
                 tempfloat = Math.Asin(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 76
+            Case tATAN
                 tempfloat = Math.Atan(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 77
+            Case tATAN2
                 ' Operands are read left to right, so the first one is y and the second is x.
                 tempfloat = Math.Atan2(getfloatvalue(curprog, 0), getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 78
+            Case tCEILING
                 tempfloat = Math.Ceiling(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 79
+            Case tCOS
                 tempfloat = Math.Cos(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 80
+            Case tCOSH
                 tempfloat = Math.Cosh(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 81
+            Case tEXP
                 tempfloat = Math.Exp(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 82
+            Case tFLOOR
                 tempfloat = Math.Floor(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 83
+            Case tLOG
                 tempfloat = Math.Log(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 84
+            Case tLOG10
                 tempfloat = Math.Log10(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 85
+            Case tMAX
                 ' Max and Min go through the Single tempfloat2, so large or fine values lose
                 ' precision here, unlike Pow or Sqrt.
                 tempfloat2 = Math.Max(getfloatvalue(curprog, 0), getfloatvalue(curprog, 0))
                 temp1 = tempfloat2.ToString
                 GoTo runpr1
-            Case 86
+            Case tMIN
                 tempfloat2 = Math.Min(getfloatvalue(curprog, 0), getfloatvalue(curprog, 0))
                 temp1 = tempfloat2.ToString
                 GoTo runpr1
-            Case 87
+            Case tPOW
                 ' First operand is the base, second the exponent.
                 tempfloat = Math.Pow(getfloatvalue(curprog, 0), getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 88
+            Case tROUND
                 tempfloat = Math.Round(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 89
+            Case tSIN
                 tempfloat = Math.Sin(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 90
+            Case tSINH
                 tempfloat = Math.Sinh(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 91
+            Case tTAN
                 tempfloat = Math.Tan(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 92
+            Case tTANH
                 tempfloat = Math.Tanh(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
-            Case 93
+            Case tSQRT
                 tempfloat = Math.Sqrt(getfloatvalue(curprog, 0))
                 temp1 = tempfloat.ToString
                 GoTo runpr1
             Case 94
                 temp1 = "1"
                 GoTo RUNPR1
-            Case 57
+            Case Tokens.runrandom
                 tempint = runrandom(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 46
+            Case Tokens.lookup
                 tempint = runlookup(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 47
+            Case Tokens.lookdown
                 tempint = runlookdown(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 54
+            Case tGETTICS
                 tempint = rungettics(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 50
+            Case Tokens.peek
                 tempint = runpeek(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 53
+            Case Tokens.getlabel
                 tempint = rungetlabel(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 61
+            Case Tokens.mid
                 temp1 = runmid(curprog)
                 GoTo runpr1
-            Case 62
+            Case Tokens.Left
                 temp1 = runleft(curprog)
                 GoTo runpr1
-            Case 63
+            Case Tokens.Right
                 temp1 = runright(curprog)
                 GoTo runpr1
-            Case 64
+            Case Tokens.len
                 tempint = runlen(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 65
+            Case Tokens.replace
                 temp1 = runreplace(curprog)
                 GoTo runpr1
-            Case 60
+            Case Tokens.instr
                 tempint = runinstr(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 95
+            Case Tokens.getword
                 temp1 = rungetword(curprog)
                 GoTo runpr1
-            Case 96
+            Case Tokens.upper
                 temp1 = getstringvalue(curprog, 0).ToUpper
                 GoTo runpr1
-            Case 97
+            Case Tokens.lower
                 temp1 = getstringvalue(curprog, 0).ToLower
                 GoTo runpr1
-            Case 103
+            Case Tokens.proper
                 tempstring = getstringvalue(curprog, 0)
                 If tempstring.Length > 0 Then
                     ' Only the first character is upper-cased; the rest of the string keeps its
@@ -436,72 +436,72 @@ handshift1:
                 End If
                 temp1 = tempstring
                 GoTo runpr1
-            Case 114
+            Case tCALCRPN
                 temp1 = GetRPN(getstringvalue(curprog, 0), getstringvalue(curprog, 0))
                 GoTo runpr1
-            Case 115
+            Case tGETOWNER
                 temp1 = Module1.getowner()
                 GoTo runpr1
-            Case 98
+            Case Tokens.trim
                 temp1 = runtrim(curprog, 0)
                 GoTo runpr1
-            Case 99
+            Case tTRIMEND
                 temp1 = runtrim(curprog, 1)
                 GoTo runpr1
-            Case 100
+            Case tTRIMSTART
                 temp1 = runtrim(curprog, 2)
                 GoTo runpr1
-            Case 101
+            Case Tokens.beginswith
                 tempint = runbeginswith(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 102
+            Case Tokens.endswith
                 tempint = runendswith(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 104
+            Case Tokens.parse
                 temp1 = runparsevalue(curprog)
                 GoTo runpr1
-            Case 105
+            Case Tokens.insert
                 temp1 = runinsert(curprog)
                 GoTo runpr1
-            Case 106
+            Case Tokens.overlay
                 temp1 = runoverlay(curprog)
                 GoTo runpr1
-            Case 137
+            Case tCOLORBOX
                 temp1 = doruncolorbox(curprog)
                 GoTo runpr1
-            Case 138
+            Case tAPPINFO
                 temp1 = dorunappinfo(curprog)
                 GoTo runpr1
-            Case 59
+            Case tINPUTBOX
                 temp1 = runinputbox(curprog)
                 GoTo runpr1
-            Case 58
+            Case tMSGBOX
                 tempint = runmsgbox(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 24
+            Case Tokens.args
                 temp1 = runargs(curprog)
                 GoTo runpr1
-            Case 28
+            Case Tokens.gettime
                 temp1 = rungettime(curprog)
                 GoTo runpr1
-            Case 27
+            Case Tokens.getdate
                 temp1 = rungetdate(curprog)
                 GoTo runpr1
-            Case 129
+            Case Tokens.wild
                 tempint = runwild(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 130
+            Case Tokens.hex
                 temp1 = runhex(curprog)
                 GoTo runpr1
-            Case 134
+            Case Tokens.iff
                 tempfloat2 = Fix(getfloatvalue(curprog, 0))
                 temp1 = tempfloat2.ToString
                 GoTo runpr1
-            Case 142
+            Case Tokens.fuzzy
                 tempint = runfuzzy(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
@@ -509,12 +509,12 @@ handshift1:
         End Select
 
 
-handshift:
+formcommands:
         cmdx = curprog.getcodeinc()
         Select Case cmdx
             ' Returns the button's current count, then stores the second operand as the new count.
             ' A second operand of -1 only reads the count.
-            Case 5 ' BUTTON variables
+            Case Tokens.btncount ' BUTTON variables
                 tempint = getvalue(curprog, 0)
                 temp1 = Format(ZWinForm.ZeusButtonArray(tempint).counts)
                 tempint2 = getvalue(curprog, 0)
@@ -523,35 +523,35 @@ handshift:
                 End If
                 ZWinForm.ZeusButtonArray(tempint).counts = tempint2
                 GoTo runpr1
-            Case 6
+            Case Tokens.boxval
                 tempint = getvalue(curprog, 0)
                 temp1 = ZWinForm.ZeusTextBoxArray(tempint).Text
                 GoTo runpr1
-            Case 27 ' Mouse down flag
+            Case Tokens.mb ' Mouse down flag
                 tempint = ZWinForm.MDownFlag
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 46 ' Mouse moving flag
+            Case Tokens.mm ' Mouse moving flag
                 tempint = ZWinForm.MMoveFlag
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 43
+            Case Tokens.tmx
                 tempint = ZWinForm.MMX
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 44
+            Case Tokens.tmy
                 tempint = ZWinForm.MMY
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 28
+            Case Tokens.curx
                 tempint = ZWinForm.MX
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 29
+            Case Tokens.cury
                 tempint = ZWinForm.MY
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 33
+            Case Tokens.mcheck
                 tempint = getvalue(curprog, 0)
                 tempint2 = getvalue(curprog, 0)
                 ' Index 0 searches menus 1 to 25 for the first enabled item with a pending value
@@ -581,7 +581,7 @@ handshift:
                 If tempint2 = -1 Then GoTo runpr1
                 MenuItems(tempint) = tempint2
                 GoTo runpr1
-            Case 21
+            Case Tokens.addimage
                 tempstring = getstringvalue(curprog, 0)
                 ' The first free image slot (ZeusImages = 0) is reused. If every slot is taken,
                 ' the bitmap goes at index Length, one past the current array. The chosen index is
@@ -598,7 +598,7 @@ handshift:
                 temp1 = i.ToString
                 GoTo runpr1
 
-            Case 41
+            Case Tokens.bitmap
 
                 tempint = getvalue(curprog, 0)
                 tempint2 = getvalue(curprog, 0)
@@ -616,46 +616,46 @@ handshift:
                 ZWinForm.ZeusCreateBitMap(i, tempint, tempint2)
                 temp1 = i.ToString
                 GoTo runpr1
-            Case 47
+            Case Tokens.allbutton
                 ' Read-and-clear: the button flag is returned once and then reset to 0.
                 temp1 = AllButtons.ToString
                 AllButtons = 0
                 GoTo runpr1
-            Case 51
+            Case Tokens.selval
                 tempint = getvalue(curprog, 0)
                 temp1 = ZWinForm.ZeusTextBoxArray(tempint).SelectedText
                 GoTo runpr1
-            Case 72
+            Case Tokens.textheight
                 tempint = ZWinForm.GetTextHeight(getstringvalue(curprog, 0))
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 71
+            Case Tokens.textwidth
                 tempint = ZWinForm.GetTextWidth(getstringvalue(curprog, 0))
                 temp1 = tempint.ToString
                 GoTo runpr1
             Case Else : GoTo prlp
         End Select
 
-handshift4:
+SocketCommands:
 
         cmdx = curprog.getcodeinc()
         Select Case cmdx
-            Case 663
+            Case tSOCKDATA
                 temp1 = procsockdata(curprog)
                 GoTo runpr1
-            Case 666
-                tempint = procsockdata2(curprog, 666)
+            Case tSOCKSTATE
+                tempint = procsockdata2(curprog, tSOCKSTATE)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 665
-                tempint = procsockdata2(curprog, 665)
+            Case tSOCKERROR
+                tempint = procsockdata2(curprog, tSOCKERROR)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 667
-                tempint = procsockdata2(curprog, 667)
+            Case tSOCKBUFF
+                tempint = procsockdata2(curprog, tSOCKBUFF)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 668
+            Case tSOCKINPUT
                 tempint = getvalue(curprog, 0)
                 ' A negative socket number is treated as socket 0.
                 If tempint < 0 Then tempint = 0
@@ -672,11 +672,11 @@ handshift4:
                 End If
                 temp1 = SocketsC(tempint).InputString()
                 GoTo runpr1
-            Case 670
-                tempint = procsockdata2(curprog, 670)
+            Case tSOCKQUICKCHECK
+                tempint = procsockdata2(curprog, tSOCKQUICKCHECK)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 671
+            Case tSOCKGETBYTE
                 tempint = getvalue(curprog, 0)
                 ' Same index rules as reading a string, but a missing socket returns 0.
                 If tempint < 0 Then tempint = 0
@@ -693,87 +693,87 @@ handshift4:
                 GoTo runpr1
             Case Else : GoTo prlp
         End Select
-handshift5:
+GPSCOMMANDS:
 
         cmdx = curprog.getcodeinc()
         Select Case cmdx
-            Case 525
+            Case tGPSDONE
                 tempint = GPSDecode.GPSstatus
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 527
+            Case tGPSUTIME
                 temp1 = GPSDecode.UTCTime
                 GoTo runpr1
-            Case 528
+            Case tGPSUDATE
                 temp1 = GPSDecode.UTCDate
                 GoTo runpr1
-            Case 529
+            Case tGPSLATITUDE
                 temp1 = GPSDecode.Latitude
                 GoTo runpr1
-            Case 530
+            Case tGPSLONGITUDE
                 temp1 = GPSDecode.Longitude
                 GoTo runpr1
-            Case 532
+            Case tGPSLATITUDEHEM
                 temp1 = GPSDecode.LatitudeHemisphere
                 GoTo runpr1
-            Case 531
+            Case tGPSLONGITUDEHEM
                 temp1 = GPSDecode.LongitudeHemisphere
                 GoTo runpr1
-            Case 533
+            Case tGPSTIME
                 temp1 = GPSDecode.LocalTime
                 GoTo runpr1
-            Case 534
+            Case tGPSDATE
                 temp1 = GPSDecode.LocalDate
                 GoTo runpr1
-            Case 535
+            Case tGPSSATELLITES
                 temp1 = GPSDecode.NumberOfSatellites
                 GoTo runpr1
-            Case 536
+            Case tGPSALTITUDE
                 temp1 = GPSDecode.Altitude
                 GoTo runpr1
-            Case 537
+            Case tGPSCOURSE
                 temp1 = GPSDecode.CourseOverGround
                 GoTo runpr1
-            Case 538
+            Case tGPSSPEED
                 temp1 = GPSDecode.SpeedOverGround
                 GoTo runpr1
-            Case 539
+            Case tGPSUNITLAT
                 tempint = GPSDecode.GPSunitlat
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 540
+            Case tGPSUNITLONG
                 tempint = GPSDecode.GPSunitlong
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 541
+            Case tGPSLATITUDEDEC
                 tempint = GPSDecode.GPSlatitudedec
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 542
+            Case tGPSLONGITUDEDEC
                 tempint = GPSDecode.GPSlongitudedec
                 temp1 = tempint.ToString
                 GoTo runpr1
             Case Else : GoTo prlp
         End Select
-handshift2:
+REGROUTINE:
         cmdx = curprog.getcodeinc()
         Select Case cmdx
-            Case 680
+            Case tREGCREATEKEY
                 tempint = runregcreate(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 681
+            Case tREGDELETEKEY
                 tempint = runregdelete(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 683
+            Case tREGGETVALUE
                 temp1 = runreggetvalue(curprog)
                 GoTo runpr1
-            Case 682
+            Case tREGSETVALUE
                 tempint = runregsetvalue(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
-            Case 684
+            Case tREGDELETEVALUE
                 tempint = runregdeletevalue(curprog)
                 temp1 = tempint.ToString
                 GoTo runpr1
@@ -811,23 +811,18 @@ procdbtext:
     ''' mode 0 prints the operand as an integer; any other mode prints it as a Single.
     ''' </summary>
     Function procdebugdec(ByVal curprog As EngineObj.progdef, ByVal mode As Integer) As String
-        Dim tempint As Integer
-        Dim tempfloat2 As Single
         If mode = 0 Then
-            tempint = getvalue(curprog, 1)
-            Return tempint.ToString
+            Return getvalue(curprog, 1).ToString
         Else
-            tempfloat2 = getfloatvalue(curprog, 1)
-            Return tempfloat2.ToString
+            Return getfloatvalue(curprog, 1).ToString
         End If
     End Function
 
     Sub runplaysound(ByVal curprog As EngineObj.progdef)
         Dim result As String
-        Dim result2 As Integer
         result = getstringvalue(curprog, 0)
         result = procpath(result)
-        result2 = PlaySound(result, 0, Fix(131073))
+        PlaySound(result, 0, SoundFlags.SND_FILENAME Or SoundFlags.SND_ASYNC)
     End Sub
 
     Sub runplaysoundr(ByVal curprog As EngineObj.progdef)
@@ -838,7 +833,7 @@ procdbtext:
         bufferstore = getstringvalue(curprog, 0)
         Try
             Dim ThisAssemblyName As String
-            ThisAssemblyName = System.Reflection.Assembly.Load(result).GetName().Name.ToString()
+            ThisAssemblyName = System.Reflection.Assembly.Load(result).GetName().Name
             ' The resource name is the assembly's simple name, a dot, then the given resource
             ' name.
             PlayStream = System.Reflection.Assembly.Load(result).GetManifestResourceStream(ThisAssemblyName & "." & bufferstore) ' Get resource from compiled assembly
@@ -852,7 +847,7 @@ procdbtext:
             PlayStream.Close()
             ' The buffer is a module-level field, so it stays referenced after this Sub returns.
             ' It is replaced by the next call.
-            PlaySound(tplaybuffer, 0, Fix(5))
+            PlaySound(tplaybuffer, 0, SoundFlags.SND_MEMORY Or SoundFlags.SND_ASYNC)
         Catch
         End Try
     End Sub
@@ -946,18 +941,18 @@ procdbtext:
     ''' </summary>
     Sub runassignarray(ByVal curprog As EngineObj.progdef, ByVal mode As Integer)
         Dim assigntloc As Integer
-        Dim xtp, xtp2 As Integer
+        Dim rowlength, column As Integer
         If mode = 0 Then
             assigntloc = curprog.getcodeinc()
-            xtp2 = getvalue(curprog, 0)
-            assigntloc = assigntloc + xtp2
+            column = getvalue(curprog, 0)
+            assigntloc = assigntloc + column
         Else
             assigntloc = curprog.getcodeinc()
-            xtp = curprog.getcodeinc()
-            xtp2 = getvalue(curprog, 0)
-            Dim tmensx As Integer
-            tmensx = getvalue(curprog, 0)
-            assigntloc = assigntloc + (tmensx * xtp + xtp2)
+            rowlength = curprog.getcodeinc()
+            column = getvalue(curprog, 0)
+            Dim row As Integer
+            row = getvalue(curprog, 0)
+            assigntloc = assigntloc + (row * rowlength + column)
         End If
         curprog.setintvarbvalue(assigntloc, getvalue(curprog, 0))
     End Sub
@@ -973,18 +968,18 @@ procdbtext:
     ''' </summary>
     Sub runassignfarray(ByVal curprog As EngineObj.progdef, ByVal mode As Integer)
         Dim assigntloc As Integer
-        Dim xtp, xtp2 As Integer
+        Dim rowlength, column As Integer
         If mode = 0 Then
             assigntloc = curprog.getcodeinc()
-            xtp2 = getvalue(curprog, 0)
-            assigntloc = assigntloc + xtp2
+            column = getvalue(curprog, 0)
+            assigntloc = assigntloc + column
         Else
             assigntloc = curprog.getcodeinc()
-            xtp = curprog.getcodeinc()
-            xtp2 = getvalue(curprog, 0)
-            Dim tmensx As Integer
-            tmensx = getvalue(curprog, 0)
-            assigntloc = assigntloc + (tmensx * xtp + xtp2)
+            rowlength = curprog.getcodeinc()
+            column = getvalue(curprog, 0)
+            Dim row As Integer
+            row = getvalue(curprog, 0)
+            assigntloc = assigntloc + (row * rowlength + column)
         End If
         curprog.setfloatvarbvalue(assigntloc, getfloatvalue(curprog, 0))
     End Sub
@@ -1000,18 +995,18 @@ procdbtext:
     ''' </summary>
     Sub runassignsarray(ByVal curprog As EngineObj.progdef, ByVal mode As Integer)
         Dim assigntloc As Integer
-        Dim xtp, xtp2 As Integer
+        Dim rowlength, column As Integer
         If mode = 0 Then
             assigntloc = curprog.getcodeinc()
-            xtp2 = getvalue(curprog, 0)
-            assigntloc = assigntloc + xtp2
+            column = getvalue(curprog, 0)
+            assigntloc = assigntloc + column
         Else
             assigntloc = curprog.getcodeinc()
-            xtp = curprog.getcodeinc()
-            xtp2 = getvalue(curprog, 0)
-            Dim tmensx As Integer
-            tmensx = getvalue(curprog, 0)
-            assigntloc = assigntloc + (tmensx * xtp + xtp2)
+            rowlength = curprog.getcodeinc()
+            column = getvalue(curprog, 0)
+            Dim row As Integer
+            row = getvalue(curprog, 0)
+            assigntloc = assigntloc + (row * rowlength + column)
         End If
         curprog.setstringvarbvalue(assigntloc, getstringvalue(curprog, 0))
     End Sub
