@@ -75,7 +75,7 @@ Label2:
         Select Case tok
 
 #Region " Special Long Strings"
-            Case &H8D  ' CMD Args
+            Case tAPPARGS  ' CMD Args
                 ans = ""
                 l = (Environment.GetCommandLineArgs.Length)
                 If l > 1 Then
@@ -91,167 +91,167 @@ Label2:
                     Next
                 End If
 
-            Case &H87  ' RunTimer
+            Case Tokens.Runningtimer  ' RunTimer
                 Dim x0 As Long = doruntimer(curprog)
                 ans = x0.ToString
 
-            Case &H84  ' ReadBit
+            Case Tokens.Bitread  ' ReadBit
                 Dim x0 As Integer = runreadbit(curprog)
                 ans = x0.ToString
 
-            Case &H83  ' WriteBit
+            Case Tokens.Bitwrite  ' WriteBit
                 Dim x0 As Integer = runwritebit(curprog)
                 ans = x0.ToString
 
-            Case &H80  ' ClipGet
+            Case Tokens.CLIPGET  ' ClipGet
                 ans = runclipget(curprog)
 
-            Case &HAA  ' Reg*
+            Case Tokens.reg  ' Reg*
                 GoTo parseintreg
 
-            Case &H7D  ' DecS
+            Case Tokens.Inc  ' DecS
                 ans = runincS(curprog)
 
-            Case &H7E  ' Dec
+            Case Tokens.dec  ' Dec
                 ans = rundecS(curprog)
 
-            Case &H8B  ' ToFloat
+            Case Tokens.tofloat  ' ToFloat
                 Dim x0 As Single = runtofloat(curprog)
                 ans = x0.ToString
 
-            Case &H8C  ' FromFloat
+            Case Tokens.fromfloat  ' FromFloat
                 g = runfromfloat(curprog)
                 ans = g.ToString
-            Case &H7C  ' BitGet
+            Case Tokens.bitget  ' BitGet
                 Dim x0 As Integer = runbitget(curprog)
                 ans = x0.ToString
 
-            Case &H74  ' KeyState
+            Case Tokens.KeyState  ' KeyState
                 Dim x0 As Integer = runkeystate(getvalue(curprog))
                 ans = x0.ToString
 
-            Case &H75  ' KeyDown
+            Case Tokens.KeyDown  ' KeyDown
                 Dim x0 As Integer = runkeydown(getvalue(curprog))
                 ans = x0.ToString
-            Case &HA5
+            Case tSOCK
 
                 GoTo parseintsock
 
-            Case &HA2  ' RS232Cmd*
+            Case Tokens.KRDB  ' RS232Cmd*
                 ans = runKRDB(curprog)
 
-            Case &H9F  ' ReadLine
+            Case Tokens.file  ' ReadLine
                 ans = runfile(curprog)
 
-            Case &HA0  ' FindReplaceLines         
+            Case Tokens.file2  ' FindReplaceLines         
                 Dim x0 As Integer = runfile2(curprog)
                 ans = x0.ToString
 
-            Case &H97
+            Case tGPS
                 GoTo parseintgps
 
 
-            Case &H91  ' FloatToSerial
+            Case Tokens.Com  ' FloatToSerial
                 ans = runcomS(curprog)
-            Case &H29  ' String lookup commands
+            Case tACOMMAND  ' String lookup commands
 
                 GoTo parseintlookup
 
-            Case &H2C  ' Zeus Dir
+            Case tAWCOMMAND  ' Zeus Dir
                 GoTo parseintstring1
 #End Region
 
-            Case &H5  ' LiteralString
+            Case Tokens.lval  ' LiteralString
                 ans = curprog.readstringliteralvalue
-            Case &H0 ' the end
+            Case Tokens.cend ' the end
                 curprog.cmdstat = &H0
                 ' The result is the combined string s, not the last value read, so a value only
                 ' counts once its combine code has run.
                 Return (s)
                 ' simply pass back to caling function
-            Case &HB  '  Integer variables
+            Case Tokens.imm  '  Integer variables
                 ' The integer literal is stored inline as the next code.
                 Dim x3 As Integer = curprog.getcodeinc()
                 ans = x3.ToString
-            Case &H12  ' Floating variables
+            Case Tokens.fval  ' Floating variables
                 Dim x5 As Single = curprog.readfloatliteralvalue
                 ans = x5.ToString
 
-            Case &H13  ' Floating Var
+            Case Tokens.fvarb  ' Floating Var
                 Dim x5 As Single = curprog.readfloatvarbvalue(&H0)
                 ans = x5.ToString
 
-            Case &H17  ' string var
+            Case Tokens.Sval  ' string var
                 ' Read item from string variable array using fixed offset.
                 ans = curprog.readstringvarbvalue(&H0)
-            Case &H2  ' integer constant
+            Case Tokens.varb  ' integer constant
                 Dim x0 As Integer = curprog.readintvarbvalue(&H0)
                 ans = x0.ToString
-            Case &H8  ' Call
+            Case Tokens.exiterror  ' Call
                 ' Pass back to calling function with call command
                 ' to get into calling batch
-                curprog.cmdstat = &H8
+                curprog.cmdstat = Tokens.exiterror
                 Return (s)
-            Case &H1C  ' GoSub
+            Case Tokens.closebracket  ' GoSub
                 ' Same as call, but now pass a return with the "GoSub" command
                 ' This code just passes back
-                curprog.cmdstat = &H1C
+                curprog.cmdstat = Tokens.closebracket
                 Return (s)
-            Case &H24  ' Set *
+            Case tFORCEINTMODE  ' Set *
                 def = 1
                 GoTo Label2
-            Case &H25  ' Set^
+            Case tFORCEFLOATMODE  ' Set^
                 def = 0
                 GoTo Label2
-            Case &H26  ' Set1
+            Case tFORCECHARMODE  ' Set1
                 def = 2
                 GoTo Label2
-            Case &H27  '  Lets
+            Case tFORCEVALMODE  '  Lets
                 def = 3
                 GoTo Label2
-            Case &H28  '  get
+            Case tFORCEASCMODE  '  get
                 def = 4
                 GoTo Label2
-            Case &H2B  ' Let
+            Case tFORCESTRINGMODE  ' Let
                 def = 5
                 ' Let is being used as a marker
                 GoTo Label2
-            Case &H16  ' Float variable (type 1)
+            Case Tokens.fvarbN  ' Float variable (type 1)
 
                 g = curprog.readfloatvarbvalue(&H1)
                 ans = g.ToString
 
-            Case &H15  ' isinteger64
+            Case Tokens.varbN  ' isinteger64
                 Dim x0 As Integer = curprog.readintvarbvalue(&H1)
                 ans = x0.ToString
 
-            Case &H2A  ' String Var
+            Case Tokens.SvarbN  ' String Var
                 ans = curprog.readstringvarbvalue(&H1)
-            Case &H2D  ' IntM
+            Case Tokens.varbm  ' IntM
                 Dim x0 As Integer = curprog.readintmvarbvalue()
                 ans = x0.ToString
-            Case &H2E  ' FloatM
+            Case Tokens.fvarbm  ' FloatM
                 Dim x0 As Single = curprog.readfloatmvarbvalue()
                 ans = x0.ToString
-            Case &H2F  ' StringM
+            Case Tokens.Svarbm  ' StringM
                 ans = curprog.readstringmvarbvalue()
-            Case &H46  ' Exe Procedure
+            Case Tokens.callintfunc  ' Exe Procedure
                 Dim x0 As Integer = runcallintfunc(curprog)
                 ans = x0.ToString
-            Case &H47  ' Exe Procedure
+            Case Tokens.callfloatfunc  ' Exe Procedure
                 Dim x0 As Single = runcallfloatfunc(curprog)
                 ans = x0.ToString
-            Case &H48  ' Exe Procedure
+            Case Tokens.callstringfunc  ' Exe Procedure
                 ans = runcallstringfunc(curprog)
-            Case &H9
-                curprog.cmdstat = 9
+            Case Tokens.bracket
+                curprog.cmdstat = Tokens.bracket
                 Return (s)
-            Case &HA
+            Case Tokens.plcode
                 ' When this token is not the first one read in this call and mode is nonzero, the
                 ' position steps back one so the caller reads this token again. As the first
                 ' token, or with mode 0, it is handed back as status &HA.
                 If ((pc = 1) Or (mode = 0)) Then
-                    curprog.cmdstat = &HA
+                    curprog.cmdstat = Tokens.plcode
                     Return (s)
                 Else
                     curprog.cmdstat = &H0
@@ -268,7 +268,7 @@ Label2:
                     curprog.cmdstat = 0
                     Return (s)
                 End If
-            Case &H21
+            Case Tokens.prefixopt
                 ' The cast set by the Set and Let tokens picks how the next expression becomes
                 ' text, and it falls back to 5, a plain string, after one use.
                 Select Case def
@@ -300,14 +300,14 @@ Label2:
 
                 End Select
                 def = &H5
-            Case &H22
+            Case Tokens.cquit
                 ' Ends the string without changing cmdstat, which was set to 0 on entry.
                 Return (s)
             Case Else
                 ' Style 1 shows OK and Cancel, and Cancel returns 2 and sets StopEngine. Later
                 ' calls then return "" at once, while this call keeps reading tokens.
-                tok = MsgBox("Unhandled getstringvalue token " & tok.ToString & " (getvalue)", 1)
-                If tok = 2 Then
+                tok = MsgBox("Unhandled getstringvalue token " & tok.ToString & " (getvalue)", MsgBoxStyle.OkCancel)
+                If tok = vbCancel Then
                     StopEngine = 1
                 End If
                 GoTo Label2
@@ -321,11 +321,11 @@ endstring:
         ' removes every occurrence of the value from the result. For example, result "a-b-c" with
         ' value "-" and code 2 gives "abc". Any other code leaves the result unchanged.
         Select Case curprog.getcodeinc
-            Case &H0
+            Case Tokens.cend
                 s = ans
-            Case &H2
+            Case Tokens.opsub
                 s = Replace(s, ans, "")
-            Case &H1
+            Case Tokens.opadd
                 s &= ans
 
         End Select
@@ -333,153 +333,153 @@ endstring:
 
 parseintlookup:
         Select Case curprog.getcodeinc
-            Case &HD  ' lookup
+            Case Tokens.strlookup  ' lookup
                 ans = runstrlookup(curprog)
-            Case &HF  ' lookdown
+            Case Tokens.strlookdown  ' lookdown
                 Dim x1 As Integer = runstrlookdown(curprog)
                 ans = x1.ToString
-            Case &H24
+            Case tGETARGS
                 ' Total count of passed arguments of all three kinds.
                 Dim x0 As Integer = curprog.Passedstrings + curprog.Passedints + curprog.Passedfloats
                 ans = x0.ToString
-            Case &H25
+            Case tGETARGSINT
                 ans = curprog.Passedints.ToString
-            Case &H26
+            Case tGETARGSFLOAT
                 ans = curprog.Passedfloats.ToString
-            Case &H2B  ' Passed strings
+            Case tGETARGSSTRING  ' Passed strings
                 ans = curprog.Passedstrings.ToString
-            Case &H2A
+            Case tFORMAT
                 ' Format$, 
                 ans = Format(getfloatvalue(curprog), getstringvalue(curprog))
-            Case &H49
+            Case tABS
                 g = Math.Abs(getfloatvalue(curprog))
                 ans = g.ToString
-            Case &H4A  ' ACos"
+            Case tACOS  ' ACos"
                 d = Math.Acos(getfloatvalue(curprog))
                 ans = d.ToString
-            Case &H4B  ' Asin
+            Case tASIN  ' Asin
                 d = Math.Asin(getfloatvalue(curprog))
                 ans = d.ToString
-            Case &H4C  ' Atan
+            Case tATAN  ' Atan
                 d = Math.Atan(getfloatvalue(curprog))
                 ans = d.ToString
-            Case &H4D  ' Atan2
+            Case tATAN2  ' Atan2
                 ' Arguments are read left to right, so the first expression is y and the second is
                 ' x.
                 d = Math.Atan2(getfloatvalue(curprog), getfloatvalue(curprog))
                 ans = d.ToString
 
-            Case &H4E  ' ceiling
+            Case tCEILING  ' ceiling
                 d = Math.Ceiling(getfloatvalue(curprog))
                 ans = d.ToString
 
-            Case &H4F  ' cos
+            Case tCOS  ' cos
                 d = Math.Cos(getfloatvalue(curprog))
                 ans = d.ToString
 
-            Case &H50  ' Cosh
+            Case tCOSH  ' Cosh
                 d = Math.Cosh(getfloatvalue(curprog))
                 ans = d.ToString
 
-            Case &H51  ' Exp
+            Case tEXP  ' Exp
                 d = Math.Exp(getfloatvalue(curprog))
                 ans = d.ToString
 
-            Case &H52  ' Floor
+            Case tFLOOR  ' Floor
                 d = Math.Floor(getfloatvalue(curprog))
                 ans = d.ToString
 
-            Case &H53  ' Log
+            Case tLOG  ' Log
                 ' Math.Log returns NaN or infinity instead of raising, so bad input gives that
                 ' text and the error handler is not reached.
                 d = Math.Log(getfloatvalue(curprog))
                 ans = d.ToString
 
-            Case &H54  ' Log10
+            Case tLOG10  ' Log10
                 d = Math.Log10(getfloatvalue(curprog))
                 ans = d.ToString
 
-            Case &H55  ' Max
+            Case tMAX  ' Max
                 g = Math.Max(getfloatvalue(curprog), getfloatvalue(curprog))
                 ans = g.ToString
 
-            Case &H56  ' Min
+            Case tMIN  ' Min
                 g = Math.Min(getfloatvalue(curprog), getfloatvalue(curprog))
                 ans = g.ToString
 
-            Case &H57  '  Pow
+            Case tPOW  '  Pow
                 ' The first expression read is the base and the second is the exponent.
                 d = Math.Pow(getfloatvalue(curprog), getfloatvalue(curprog))
                 ans = d.ToString
 
-            Case &H58  ' Round
+            Case tROUND  ' Round
                 ' Math.Round with no mode rounds halves to even, so 2.5 gives 2 and 3.5 gives 4.
                 d = Math.Round(getfloatvalue(curprog))
                 ans = d.ToString
 
-            Case &H59  ' Sin
+            Case tSIN  ' Sin
                 d = Math.Sin(getfloatvalue(curprog))
                 ans = d.ToString
 
-            Case &H5A  ' Sinh
+            Case tSINH  ' Sinh
                 d = Math.Sinh(getfloatvalue(curprog))
                 ans = d.ToString
 
-            Case &H5B  ' Tan
+            Case tTAN  ' Tan
                 d = Math.Tan(getfloatvalue(curprog))
                 ans = d.ToString
 
-            Case &H5C  ' Tanh
+            Case tTANH  ' Tanh
                 d = Math.Tanh(getfloatvalue(curprog))
                 ans = d.ToString
             Case &H5E  ' True
                 ans = "1"
 
-            Case &H5D  ' Sqrt
+            Case tSQRT  ' Sqrt
                 ' A negative argument gives NaN rather than an error.
                 d = Math.Sqrt(getfloatvalue(curprog))
                 ans = d.ToString
-            Case &H39
+            Case Tokens.runrandom
                 Dim x0 As Integer = runrandom(curprog)
                 ans = x0.ToString
-            Case &H2E
+            Case Tokens.lookup
                 Dim x0 As Integer = runlookup(curprog)
                 ans = x0.ToString
-            Case &H2F
+            Case Tokens.lookdown
 
                 Dim x0 As Integer = runlookdown(curprog)
                 ans = x0.ToString
 
-            Case &H36  ' GetTics
+            Case tGETTICS  ' GetTics
                 Dim x0 As Integer = rungettics(curprog)
                 ans = x0.ToString
-            Case &H32  ' Peek
+            Case Tokens.peek  ' Peek
                 Dim x0 As Integer = runpeek(curprog)
                 ans = x0.ToString
-            Case &H35  ' GetLabel
+            Case Tokens.getlabel  ' GetLabel
                 Dim x0 As Integer = rungetlabel(curprog)
                 ans = x0.ToString
-            Case &H3D  ' Mid$
+            Case Tokens.mid  ' Mid$
                 ans = runmid(curprog)
-            Case &H3E  ' Left$
+            Case Tokens.Left  ' Left$
                 ans = runleft(curprog)
-            Case &H3F  ' Right$
+            Case Tokens.Right  ' Right$
                 ans = runright(curprog)
-            Case &H40  ' Len
+            Case Tokens.len  ' Len
                 Dim x0 As Integer = runlen(curprog)
                 ans = x0.ToString
-            Case &H41
+            Case Tokens.replace
                 ans = runreplace(curprog)
-            Case &H3C
+            Case Tokens.instr
                 Dim x0 As Integer = runinstr(curprog)
                 ans = x0.ToString
-            Case &H5F  ' GetWord$(
+            Case Tokens.getword  ' GetWord$(
                 ans = rungetword(curprog)
-            Case &H60  '  ucase$
+            Case Tokens.upper  '  ucase$
                 ans = getstringvalue(curprog).ToUpper
-            Case &H61  ' lcase$
+            Case Tokens.lower  ' lcase$
                 ans = getstringvalue(curprog).ToLower
-            Case &H67  ' Proper
+            Case Tokens.proper  ' Proper
                 Dim k As String = getstringvalue(curprog)
                 If k.Length > 0 Then
                     ' Only the first character is raised to upper case, so "hELLO" becomes
@@ -489,55 +489,55 @@ parseintlookup:
                     k = ""
                 End If
                 ans = k
-            Case &H72  ' GetRPN
+            Case tCALCRPN  ' GetRPN
                 ans = GetRPN(getstringvalue(curprog), getstringvalue(curprog))
-            Case &H73  ' GetOwner
+            Case tGETOWNER  ' GetOwner
 
                 ans = getowner()
-            Case &H62  ' Trim  0 = both, 1 = Left, 2 = right
+            Case Tokens.trim  ' Trim  0 = both, 1 = Left, 2 = right
                 ans = runtrim(curprog, &H0)
-            Case &H63  ' LTrim
+            Case tTRIMEND  ' LTrim
                 ans = runtrim(curprog, &H1)
-            Case &H64  ' RTrim
+            Case tTRIMSTART  ' RTrim
                 ans = runtrim(curprog, &H2)
-            Case &H65  ' BeginsWith
+            Case Tokens.beginswith  ' BeginsWith
                 Dim x0 As Integer = runbeginswith(curprog)
                 ans = x0.ToString
-            Case &H66  ' EndsWith
+            Case Tokens.endswith  ' EndsWith
                 Dim x0 As Integer = runendswith(curprog)
                 ans = x0.ToString
-            Case &H68  ' parse value
+            Case Tokens.parse  ' parse value
                 ans = runparsevalue(curprog)
-            Case &H69  ' Insert
+            Case Tokens.insert  ' Insert
 
                 ans = runinsert(curprog)
-            Case &H6A  ' Overlay
+            Case Tokens.overlay  ' Overlay
                 ans = runoverlay(curprog)
-            Case &H3B
+            Case tINPUTBOX
                 ans = runinputbox(curprog)
-            Case &H89
+            Case tCOLORBOX
                 ans = doruncolorbox(curprog)
-            Case &H8A
+            Case tAPPINFO
                 ans = dorunappinfo(curprog)
-            Case &H3A  ' MsgBox$
+            Case tMSGBOX  ' MsgBox$
                 Dim x0 As Integer = runmsgbox(curprog)
                 ans = x0.ToString
-            Case &H18
+            Case Tokens.args
                 ans = runargs(curprog)
-            Case &H1C
+            Case Tokens.gettime
                 ans = rungettime(curprog)
-            Case &H1B
+            Case Tokens.getdate
                 ans = rungetdate(curprog)
-            Case &H81
+            Case Tokens.wild
                 Dim x0 As Integer = runwild(curprog)
                 ans = x0.ToString
-            Case &H82
+            Case Tokens.hex
                 ans = runhex(curprog)
-            Case &H86
+            Case Tokens.iff
                 ' Fix truncates toward zero, so -2.7 gives -2.
                 Dim x0 As Single = Fix(getfloatvalue(curprog))
                 ans = x0.ToString
-            Case &H8E
+            Case Tokens.fuzzy
                 Dim x0 As Integer = runfuzzy(curprog)
                 ans = x0.ToString
             Case Else
@@ -549,7 +549,7 @@ parseintlookup:
 
 parseintstring1:
         Select Case curprog.getcodeinc
-            Case &H5
+            Case Tokens.btncount
                 x = getvalue(curprog)
                 ' Returns the button's current count, then reads a new one. A value of -1 leaves
                 ' the count unchanged.
@@ -557,29 +557,29 @@ parseintstring1:
                 l = getvalue(curprog)
                 If l = -1 Then GoTo endstring
                 ZWinForm.ZeusButtonArray(x).counts = l
-            Case &H6  ' Textbox$
+            Case Tokens.boxval  ' Textbox$
                 x = getvalue(curprog)
                 ans = ZWinForm.ZeusTextBoxArray(x).Text
-            Case &H1B  ' mdownflag
+            Case Tokens.mb  ' mdownflag
                 Dim x0 As Integer = ZWinForm.MDownFlag
                 ans = x0.ToString
-            Case &H2E  ' mMoveFlag
+            Case Tokens.mm  ' mMoveFlag
                 Dim x0 As Integer = ZWinForm.MMoveFlag
                 ans = x0.ToString
-            Case &H2B  ' MMX
+            Case Tokens.tmx  ' MMX
                 Dim x0 As Integer = ZWinForm.MMX
                 ans = x0.ToString
-            Case &H2C  ' MMY
+            Case Tokens.tmy  ' MMY
                 Dim x0 As Integer = ZWinForm.MMY
                 ans = x0.ToString
-            Case &H1C  ' MX
+            Case Tokens.curx  ' MX
                 Dim x0 As Integer = ZWinForm.MX
                 ans = x0.ToString
-            Case &H1D  ' MY
+            Case Tokens.cury  ' MY
                 Dim x0 As Integer = ZWinForm.MY
                 ans = x0.ToString
 
-            Case &H21  ' GetMenuItem(def,item)
+            Case Tokens.mcheck  ' GetMenuItem(def,item)
                 Dim x0 As Integer
                 Dim i1 As Integer
                 x0 = getvalue(curprog)
@@ -599,13 +599,13 @@ parseintstring1:
                     Next
                 End If
                 If x0 < 1 Or x0 > 25 Then
-                    ans = CStr(0)
+                    ans = "0"
                     GoTo endstring
                 End If
 
 
                 If ZeusMenuFlags(x0) = 0 Then
-                    ans = CStr(0)
+                    ans = "0"
                     GoTo endstring
                 End If
                 ' Returns the stored item for the menu. A second argument of -1 keeps it, and any
@@ -614,7 +614,7 @@ parseintstring1:
                 If i1 = -1 Then GoTo endstring
                 MenuItems(x0) = i1
 
-            Case &H15  ' addimage(source)
+            Case Tokens.addimage  ' addimage(source)
                 Dim s2 As String
                 s2 = getstringvalue(curprog)
 
@@ -633,7 +633,7 @@ parseintstring1:
                 ZWinForm.ZeusAddBitmap(i, s2)
                 ans = i.ToString
 
-            Case &H29  ' createimage(width,heigt)
+            Case Tokens.bitmap  ' createimage(width,heigt)
                 Dim x0, x1 As Integer
                 x0 = getvalue(curprog)
                 x1 = getvalue(curprog)
@@ -651,20 +651,20 @@ parseintstring1:
 
                 ZWinForm.ZeusCreateBitMap(i, x0, x1)
                 ans = i.ToString
-            Case &H2F
+            Case Tokens.allbutton
 
                 ' Reading the value clears it, so each button report is returned once.
                 ans = AllButtons.ToString
                 AllButtons = 0
-            Case &H33  ' textsel
+            Case Tokens.selval  ' textsel
                 x = getvalue(curprog)
                 ans = ZWinForm.ZeusTextBoxArray(x).SelectedText
 
-            Case &H48  '  GetTextHeight
+            Case Tokens.textheight  '  GetTextHeight
                 Dim x0 As Integer = ZWinForm.GetTextHeight(getstringvalue(curprog))
 
                 ans = x0.ToString
-            Case &H47  '  GetTextWidth
+            Case Tokens.textwidth  '  GetTextWidth
                 Dim x0 As Integer = ZWinForm.GetTextWidth(getstringvalue(curprog))
                 ans = x0.ToString
             Case Else
@@ -675,18 +675,18 @@ parseintstring1:
 parseintsock:
 
         Select Case curprog.getcodeinc
-            Case &H297
+            Case tSOCKDATA
                 ans = procsockdata(curprog)
-            Case &H29A
-                Dim x0 As Integer = procsockdata2(curprog, &H29A)
+            Case tSOCKSTATE
+                Dim x0 As Integer = procsockdata2(curprog, tSOCKSTATE)
                 ans = x0.ToString
-            Case &H299
-                Dim x0 As Integer = procsockdata2(curprog, &H299)
+            Case tSOCKERROR
+                Dim x0 As Integer = procsockdata2(curprog, tSOCKERROR)
                 ans = x0.ToString
-            Case &H29B
-                Dim x0 As Integer = procsockdata2(curprog, &H29B)
+            Case tSOCKBUFF
+                Dim x0 As Integer = procsockdata2(curprog, tSOCKBUFF)
                 ans = x0.ToString
-            Case &H29C
+            Case tSOCKINPUT
                 ' InputString
                 Dim x0 As Integer
                 x0 = getvalue(curprog)
@@ -706,21 +706,21 @@ parseintsock:
                     GoTo endstring
                 End If
                 ans = SocketsC(x0).InputString
-            Case &H29E  ' (98)SockProc data
-                Dim x0 As Integer = procsockdata2(curprog, &H29E)
+            Case tSOCKQUICKCHECK  ' (98)SockProc data
+                Dim x0 As Integer = procsockdata2(curprog, tSOCKQUICKCHECK)
                 ans = x0.ToString
-            Case &H29F  ' (98)SockProc data
+            Case tSOCKGETBYTE  ' (98)SockProc data
                 Dim x0 As Integer
                 x0 = getvalue(curprog)
                 If x0 < 0 Then x0 = 0
                 ' Out-of-range or unused sockets read as "0".
                 If x0 > SocketIndex Then
-                    ans = CStr(0)
+                    ans = "0"
                     GoTo endstring
                 End If
 
                 If SocketUsed(x0) = 0 Then
-                    ans = CStr(0)
+                    ans = "0"
                     GoTo endstring
                 End If
                 Dim x1 As Integer = SocketsC(x0).getbyte
@@ -728,9 +728,9 @@ parseintsock:
                 ans = x1.ToString
 
             ' These sub-codes give no value and read no combine code.
-            Case &H298
+            Case tSOCKOUTPUT
                 GoTo Label2
-            Case &H29D
+            Case tSOCKCLEARE
                 GoTo Label2
             Case Else
                 GoTo Label2
@@ -739,47 +739,47 @@ parseintsock:
 
 parseintgps:
         Select Case curprog.getcodeinc
-            Case &H20D
+            Case tGPSDONE
                 Dim x0 As Integer = GPSDecode.GPSstatus
 
                 ans = x0.ToString
-            Case &H20F
+            Case tGPSUTIME
                 ans = GPSDecode.UTCTime
-            Case &H210
+            Case tGPSUDATE
                 ans = GPSDecode.UTCDate
-            Case &H211
+            Case tGPSLATITUDE
                 ans = GPSDecode.Latitude
-            Case &H212
+            Case tGPSLONGITUDE
                 ans = GPSDecode.Longitude
-            Case &H214
+            Case tGPSLATITUDEHEM
                 ans = GPSDecode.LatitudeHemisphere
-            Case &H213
+            Case tGPSLONGITUDEHEM
                 ans = GPSDecode.LongitudeHemisphere
-            Case &H215
+            Case tGPSTIME
                 ans = GPSDecode.LocalTime
-            Case &H216
+            Case tGPSDATE
                 ans = GPSDecode.LocalDate
-            Case &H217
+            Case tGPSSATELLITES
                 ans = GPSDecode.NumberOfSatellites
-            Case &H218
+            Case tGPSALTITUDE
                 ans = GPSDecode.Altitude
-            Case &H219
+            Case tGPSCOURSE
                 ans = GPSDecode.CourseOverGround
-            Case &H21A
+            Case tGPSSPEED
                 ans = GPSDecode.SpeedOverGround
-            Case &H21B
+            Case tGPSUNITLAT
                 Dim x0 As Integer = GPSDecode.GPSunitlat
 
                 ans = x0.ToString
-            Case &H21C
+            Case tGPSUNITLONG
                 Dim x0 As Integer = GPSDecode.GPSunitlong
 
                 ans = x0.ToString
-            Case &H21D
+            Case tGPSLATITUDEDEC
                 Dim x0 As Integer = GPSDecode.GPSlatitudedec
 
                 ans = x0.ToString
-            Case &H21E
+            Case tGPSLONGITUDEDEC
                 Dim x0 As Integer = GPSDecode.GPSlongitudedec
 
                 ans = x0.ToString
@@ -794,21 +794,21 @@ parseintgps:
         ' 684	    - variable
 parseintreg:
         Select Case curprog.getcodeinc
-            Case &H2A8 ' 680
+            Case tREGCREATEKEY ' 680
                 Dim x0 As Integer = runregcreate(curprog)
                 ans = x0.ToString
 
-            Case &H2A9  ' RegDeleteItem
+            Case tREGDELETEKEY  ' RegDeleteItem
                 Dim x0 As Integer = runregdelete(curprog)
                 ans = x0.ToString
 
-            Case &H2AB ' reg getvalue
+            Case tREGGETVALUE ' reg getvalue
                 ans = runreggetvalue(curprog)
-            Case &H2AA ' reg setvalue
+            Case tREGSETVALUE ' reg setvalue
                 Dim x0 As Integer = runregsetvalue(curprog)
                 ans = x0.ToString
 
-            Case &H2AC ' reg delete value
+            Case tREGDELETEVALUE ' reg delete value
                 Dim x0 As Integer = runregdeletevalue(curprog)
                 ans = x0.ToString
 
