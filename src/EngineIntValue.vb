@@ -11,7 +11,7 @@ Partial Module Engine
         Dim tstr As String
         Dim arg1, arg2 As Integer
         Dim x1, y1, x2, y2 As Integer
-        Dim delta As Integer = 1
+        Dim castmode As Integer = 1
 
         ' Once StopEngine is set, every call returns 0 at once without reading any code.
         If StopEngine = 1 Then Exit Function
@@ -26,7 +26,7 @@ Partial Module Engine
         ' only for the very first token.
         pos = pos + 1
         Select Case temp2
-            Case 141
+            Case tAPPARGS
                 tstr = ""
 
                 ' Argument 0 is the program name, so argument 1 is the first user argument. With
@@ -35,121 +35,121 @@ Partial Module Engine
                     temp = CSng(Environment.GetCommandLineArgs(1)) '0 is application name
                 End If
 
-            Case 135
+            Case Tokens.Runningtimer
                 temp = doruntimer(curprog)
-            Case 132
+            Case Tokens.Bitread
                 temp = runreadbit(curprog)
-            Case 131
+            Case Tokens.Bitwrite
                 temp = runwritebit(curprog)
-            Case 128
+            Case Tokens.CLIPGET
                 temp = runclipget(curprog)
-            Case 170
+            Case Tokens.reg
                 GoTo getwithpeekg
-            Case 125     'spec GetValue
+            Case Tokens.Inc     'spec GetValue
                 temp = runinc(curprog)
-            Case 126     'spec GetValue
+            Case Tokens.dec     'spec GetValue
                 temp = rundec(curprog)
-            Case 139
+            Case Tokens.tofloat
                 temp = runtofloat(curprog)
-            Case 140
+            Case Tokens.fromfloat
                 temp = runfromfloat(curprog)
-            Case 123
+            Case tBITSET
                 temp = runbitset(curprog, 1)
-            Case 124
+            Case Tokens.bitget
                 temp = runbitget(curprog)
-            Case 116
+            Case Tokens.KeyState
                 temp = runkeystate(getvalue(curprog))
-            Case 117
+            Case Tokens.KeyDown
                 temp = runkeydown(getvalue(curprog))
-            Case 165
+            Case tSOCK
                 GoTo getwithpeekf
-            Case 162
+            Case Tokens.KRDB
                 temp = Val(runKRDB(curprog))
-            Case 159
+            Case Tokens.file
                 temp = Val(runfile(curprog))
-            Case 160
+            Case Tokens.file2
                 temp = runfile2(curprog)
-            Case 151
+            Case tGPS
                 GoTo getwithpeekf1
-            Case 145
+            Case Tokens.Com
                 temp = runcomI(curprog)
                 'these opcodes need to peep ahead for possible string command
-            Case 41
+            Case tACOMMAND
                 GoTo getintwithpeek
-            Case 44
+            Case tAWCOMMAND
                 GoTo getwithpeek
-            Case 5
+            Case Tokens.lval
                 temp = Val(curprog.readstringliteralvalue)
-            Case 0
+            Case Tokens.cend
                 'this is for expressions without closing bracket or end token
                 curprog.cmdstat = 0
                 Exit Function
-            Case 11
+            Case Tokens.imm
                 ' The constant's value is the next code word itself.
                 temp2 = curprog.getcodeinc 'a constant
                 temp = temp2
-            Case 18
+            Case Tokens.fval
                 temp = curprog.readfloatliteralvalue
-            Case 19
+            Case Tokens.fvarb
                 temp = curprog.readfloatvarbvalue(0)
-            Case 23
+            Case Tokens.Sval
                 temp = Val(curprog.readstringvarbvalue(0))
-            Case 2
+            Case Tokens.varb
                 temp = curprog.readintvarbvalue(0)
-            Case 8
+            Case Tokens.exiterror
                 ' Terminator tokens 8, 28 and 9 stop the expression and pass their own code back
                 ' in cmdstat.
-                curprog.cmdstat = 8
+                curprog.cmdstat = Tokens.exiterror
                 Exit Function
-            Case 28
-                curprog.cmdstat = 28
+            Case Tokens.closebracket
+                curprog.cmdstat = Tokens.closebracket
                 Exit Function
-            Case 36
+            Case tFORCEINTMODE
                 ' Tokens 36 to 43 only choose how the next token 33 sub-expression is converted,
                 ' then loop to read that token. The default is 1, integer.
-                delta = 1
+                castmode = 1
                 GoTo 2
-            Case 37
-                delta = 0
+            Case tFORCEFLOATMODE
+                castmode = 0
                 GoTo 2
-            Case 38
-                delta = 2
+            Case tFORCECHARMODE
+                castmode = 2
                 GoTo 2
-            Case 39
-                delta = 3
+            Case tFORCEVALMODE
+                castmode = 3
                 GoTo 2
-            Case 40
-                delta = 4
+            Case tFORCEASCMODE
+                castmode = 4
                 GoTo 2
-            Case 43
-                delta = 5
+            Case tFORCESTRINGMODE
+                castmode = 5
                 GoTo 2
-            Case 22
+            Case Tokens.fvarbN
                 temp = curprog.readfloatvarbvalue(1)
-            Case 21
+            Case Tokens.varbN
                 temp = curprog.readintvarbvalue(1)
-            Case 42
+            Case Tokens.SvarbN
                 temp = Val(curprog.readstringvarbvalue(1))
-            Case 45
+            Case Tokens.varbm
                 temp = curprog.readintmvarbvalue
-            Case 46
+            Case Tokens.fvarbm
                 temp = curprog.readfloatmvarbvalue
-            Case 47
+            Case Tokens.Svarbm
                 temp = Val(curprog.readstringmvarbvalue)
-            Case 70
+            Case Tokens.callintfunc
                 temp = runcallintfunc(curprog)
-            Case 71
+            Case Tokens.callfloatfunc
                 temp = runcallfloatfunc(curprog)
-            Case 72
+            Case Tokens.callstringfunc
                 temp = Val(runcallstringfunc(curprog))
-            Case 9
-                curprog.cmdstat = 9
+            Case Tokens.bracket
+                curprog.cmdstat = Tokens.bracket
                 Exit Function
-            Case 10
+            Case Tokens.plcode
                 ' Token 10 ends the expression only as the first operand or when mode is 0. In any
                 ' other case codepos steps back one, so the caller reads the same token 10 again.
                 If (pos = 1 Or mode = 0) Then
-                    curprog.cmdstat = 10
+                    curprog.cmdstat = Tokens.plcode
                     Exit Function
                 Else
                     curprog.cmdstat = 0
@@ -167,12 +167,12 @@ Partial Module Engine
                     curprog.codepos -= 1
                     Exit Function
                 End If
-            Case 33
+            Case Tokens.prefixopt
                 ' The sub-expression is converted by the prefix type. Type 2 keeps only the low
                 ' byte, so 300 becomes 44. Type 4 takes the character code of the first character,
                 ' and an empty string gives 0. Types 3 and 5 use Val, so "12ab" gives 12 and "abc"
                 ' gives 0.
-                Select Case delta
+                Select Case castmode
                     Case 0
                         temp = getfloatvalue(curprog, 0)
                     Case 1
@@ -184,7 +184,7 @@ Partial Module Engine
                     Case 4
                         tstr = getstringvalue(curprog, 0)
                         If tstr.Length > 0 Then
-                            temp = Asc(Mid(tstr, 1, 1)).ToString
+                            temp = Asc(Mid(tstr, 1, 1))
                         Else
                             temp = 0
                         End If
@@ -192,8 +192,8 @@ Partial Module Engine
                         temp = Val(getstringvalue(curprog, 0))
                 End Select
                 ' The prefix is reset so it applies to one sub-expression only.
-                delta = 1
-            Case 34
+                castmode = 1
+            Case Tokens.cquit
                 Exit Function
             Case Else
                 ' For an unknown token, Cancel sets StopEngine so that later calls return 0. The
@@ -207,33 +207,33 @@ Partial Module Engine
 3:      temp2 = curprog.getcodeinc  'actually an operator
         Select Case temp2
             ' Operator 0 replaces the running result with the operand instead of combining them.
-            Case 0
+            Case Tokens.cend
                 getvalue = temp
-            Case 2
+            Case Tokens.opsub
                 getvalue = getvalue - temp
-            Case 1
+            Case Tokens.opadd
                 getvalue += temp
             ' Integer overflow in any of these operators raises an error instead of wrapping.
-            Case 3
+            Case Tokens.multi
                 getvalue = getvalue * temp
             ' This is floating division, rounded back to Integer with banker's rounding: 7 / 2
             ' gives 4 and 5 / 2 gives 2. A zero divisor gives Infinity, which overflows on
             ' conversion.
-            Case 4
+            Case Tokens.divider
                 getvalue = getvalue / temp
-            Case 5
+            Case Tokens.opand
                 getvalue = getvalue And temp
-            Case 6
+            Case Tokens.opor
                 getvalue = getvalue Or temp
-            Case 7
+            Case Tokens.opxor
                 getvalue = getvalue Xor temp
-            Case 8
+            Case Tokens.remainder
                 getvalue = getvalue Mod temp
-            Case 9
+            Case Tokens.power
                 getvalue = getvalue ^ temp
             ' Integer division truncates, so 7 \ 2 gives 3. A zero divisor, here or in Mod, raises
             ' an error that goes to the handler.
-            Case 10
+            Case tdiv2
                 getvalue \= temp
         End Select
 
@@ -244,100 +244,100 @@ Partial Module Engine
 getintwithpeek:
         temp2 = curprog.getcodeinc
         Select Case temp2
-            Case 13
+            Case Tokens.strlookup
                 temp = Runstrlookup(curprog)
-            Case 15
+            Case Tokens.strlookdown
                 temp = runstrlookdown(curprog)
-            Case 36 '$ with no parameters
+            Case tGETARGS '$ with no parameters
                 temp = curprog.Passedstrings + curprog.Passedints + curprog.Passedfloats
-            Case 37 '# variable name
+            Case tGETARGSINT '# variable name
                 temp = curprog.Passedints
-            Case 38 '& variable name
+            Case tGETARGSFLOAT '& variable name
                 temp = curprog.Passedfloats
-            Case 43 '% variable name
+            Case tGETARGSSTRING '% variable name
                 temp = curprog.Passedstrings
                 'string functions
-            Case 42
+            Case tFORMAT
                 temp = Val(Format(getfloatvalue(curprog, 0), getstringvalue(curprog, 0)))
                 'Math functions
-            Case 73
+            Case tABS
                 temp = Abs(getvalue(curprog))
-            Case 74
+            Case tACOS
                 temp = Acos(getvalue(curprog))
-            Case 75
+            Case tASIN
                 temp = Asin(getvalue(curprog))
-            Case 76
+            Case tATAN
                 temp = Atan(getvalue(curprog))
-            Case 77
+            Case tATAN2
                 ' Arguments are read from the code stream in order, so the first value read is the
                 ' first argument.
                 temp = Atan2(getvalue(curprog), getvalue(curprog))
-            Case 78
+            Case tCEILING
                 temp = Ceiling(getvalue(curprog))
-            Case 79
+            Case tCOS
                 temp = Cos(getvalue(curprog))
-            Case 80
+            Case tCOSH
                 temp = Cosh(getvalue(curprog))
-            Case 81
+            Case tEXP
                 temp = Exp(getvalue(curprog))
-            Case 82
+            Case tFLOOR
                 temp = Floor(getvalue(curprog))
-            Case 83
+            Case tLOG
                 temp = Log(getvalue(curprog))
-            Case 84
+            Case tLOG10
                 temp = Log10(getvalue(curprog))
-            Case 85
+            Case tMAX
                 temp = Max(getvalue(curprog), getvalue(curprog))
-            Case 86
+            Case tMIN
                 temp = Min(getvalue(curprog), getvalue(curprog))
-            Case 87
+            Case tPOW
                 temp = Pow(getvalue(curprog), getvalue(curprog))
-            Case 88
+            Case tROUND
                 temp = Round(getvalue(curprog))
-            Case 89
+            Case tSIN
                 temp = Sin(getvalue(curprog))
-            Case 90
+            Case tSINH
                 temp = Sinh(getvalue(curprog))
-            Case 91
+            Case tTAN
                 temp = Tan(getvalue(curprog))
-            Case 92
+            Case tTANH
                 temp = Tanh(getvalue(curprog))
-            Case 93
+            Case tSQRT
                 temp = Sqrt(getvalue(curprog))
             Case 94          'debug
                 temp = 1
-            Case 57
+            Case Tokens.runrandom
                 temp = runrandom(curprog)
-            Case 46
+            Case Tokens.lookup
                 temp = runlookup(curprog)
-            Case 47
+            Case Tokens.lookdown
                 temp = runlookdown(curprog)
-            Case 54
+            Case tGETTICS
                 temp = rungettics(curprog)
-            Case 50
+            Case Tokens.peek
                 temp = runpeek(curprog)
-            Case 53
+            Case Tokens.getlabel
                 temp = rungetlabel(curprog)
-            Case 61
+            Case Tokens.mid
                 temp = Val(runmid(curprog))
-            Case 62
+            Case Tokens.Left
                 temp = Val(runleft(curprog))
-            Case 63
+            Case Tokens.Right
                 temp = Val(runright(curprog))
-            Case 64
+            Case Tokens.len
                 temp = runlen(curprog)
-            Case 65
+            Case Tokens.replace
                 temp = Val(runreplace(curprog))
-            Case 60
+            Case Tokens.instr
                 temp = runinstr(curprog)
-            Case 95
+            Case Tokens.getword
                 temp = rungetword(curprog)
-            Case 96
+            Case Tokens.upper
                 ' A string result converted to Integer raises an error unless the text is numeric.
                 temp = getstringvalue(curprog, 0).ToUpper
-            Case 97
+            Case Tokens.lower
                 temp = getstringvalue(curprog, 0).ToLower
-            Case 103
+            Case Tokens.proper
                 tstr = (getstringvalue(curprog, 0))
                 If tstr.Length > 0 Then
                     Mid(tstr, 1, 1) = Mid(tstr, 1, 1).ToUpper
@@ -345,52 +345,52 @@ getintwithpeek:
                     tstr = ""
                 End If
                 temp = tstr
-            Case 114
+            Case tCALCRPN
                 temp = GetRPN(getstringvalue(curprog, 0), getstringvalue(curprog, 0))
-            Case 115
+            Case tGETOWNER
                 temp = getowner()
-            Case 98
+            Case Tokens.trim
                 temp = runtrim(curprog, 0)
-            Case 99
+            Case tTRIMEND
                 temp = runtrim(curprog, 1)
-            Case 100
+            Case tTRIMSTART
                 temp = runtrim(curprog, 2)
-            Case 101
+            Case Tokens.beginswith
                 temp = runbeginswith(curprog)
-            Case 102
+            Case Tokens.endswith
                 temp = runendswith(curprog)
-            Case 104
+            Case Tokens.parse
                 temp = runparsevalue(curprog)
-            Case 105
+            Case Tokens.insert
                 temp = runinsert(curprog)
-            Case 106
+            Case Tokens.overlay
                 temp = runoverlay(curprog)
                 'UI functions
 
-            Case 137
+            Case tCOLORBOX
                 temp = doruncolorbox(curprog)
-            Case 138
+            Case tAPPINFO
                 temp = dorunappinfo(curprog)
-            Case 59
+            Case tINPUTBOX
                 temp = Val(Runinputbox(curprog))
-            Case 58
+            Case tMSGBOX
                 temp = runmsgbox(curprog)
                 'time and date functions
-            Case 24
+            Case Tokens.args
                 temp = Val(runargs(curprog))
-            Case 28
+            Case Tokens.gettime
                 temp = rungettime(curprog)
-            Case 27
+            Case Tokens.getdate
                 temp = rungetdate(curprog)
                 'word functions
-            Case 129
+            Case Tokens.wild
                 temp = runwild(curprog)
-            Case 130
+            Case Tokens.hex
                 temp = runhex(curprog)
                 'float functions
-            Case 134
+            Case Tokens.iff
                 temp = Fix(getfloatvalue(curprog, 0))
-            Case 142
+            Case Tokens.fuzzy
                 temp = runfuzzy(curprog)
             ' An unknown function token is consumed, and reading resumes with the next token as an
             ' operand.
@@ -402,7 +402,7 @@ getintwithpeek:
 getwithpeek:
         temp2 = curprog.getcodeinc
         Select Case temp2
-            Case 5
+            Case Tokens.btncount
                 arg1 = getvalue(curprog)
                 ' The result is the button count before any update. A second argument of -1 leaves
                 ' the count unchanged, and any other value is stored.
@@ -412,32 +412,32 @@ getwithpeek:
                 If arg2 = -1 Then GoTo 3
                 ZWinForm.ZeusButtonArray(arg1).counts = arg2
                 GoTo 3
-            Case 6
+            Case Tokens.boxval
                 arg1 = getvalue(curprog)
                 temp = Val(ZWinForm.ZeusTextBoxArray(arg1).Text)
                 GoTo 3
-            Case 45
+            Case twinmouseup
                 temp = ZWinForm.MUpFlag
                 GoTo 3
-            Case 46
+            Case Tokens.mm
                 temp = ZWinForm.MMoveFlag
                 GoTo 3
-            Case 27
+            Case Tokens.mb
                 temp = ZWinForm.MDownFlag
                 GoTo 3
-            Case 43
+            Case Tokens.tmx
                 temp = ZWinForm.tMMX
                 GoTo 3
-            Case 44
+            Case Tokens.tmy
                 temp = ZWinForm.tMMY
                 GoTo 3
-            Case 28
+            Case Tokens.curx
                 temp = ZWinForm.MX
                 GoTo 3
-            Case 29
+            Case Tokens.cury
                 temp = ZWinForm.MY
                 GoTo 3
-            Case 33
+            Case Tokens.mcheck
                 arg1 = getvalue(curprog)
                 arg2 = getvalue(curprog)
                 ' Index 0 returns the first enabled menu item from 1 to 25 whose value is above 0.
@@ -471,7 +471,7 @@ getwithpeek:
                 MenuItems(arg1) = arg2
                 GoTo 3
 
-            Case 21
+            Case Tokens.addimage
                 tstr = getstringvalue(curprog, 0)
                 ' The first slot whose ZeusImages entry is 0 is reused. When none is free, the
                 ' image goes at index Length, one past the end. The slot index is returned.
@@ -486,7 +486,7 @@ getwithpeek:
                 ZWinForm.ZeusAddBitmap(cou, tstr)
                 temp = cou
                 GoTo 3
-            Case 41
+            Case Tokens.bitmap
                 arg1 = getvalue(curprog)
                 arg2 = getvalue(curprog)
                 For cou = 0 To ZWinForm.ZeusImageArray.Length - 1
@@ -500,20 +500,20 @@ getwithpeek:
                 ZWinForm.ZeusCreateBitMap(cou, arg1, arg2)
                 temp = cou
                 GoTo 3
-            Case 47
+            Case Tokens.allbutton
                 ' AllButtons is read and then cleared, so each value is returned only once.
                 temp = AllButtons
                 AllButtons = 0
                 GoTo 3
-            Case 51
+            Case Tokens.selval
                 arg1 = getvalue(curprog)
                 temp = Val(ZWinForm.ZeusTextBoxArray(arg1).SelectedText)
                 GoTo 3
                 'window fields
 
-            Case 72
+            Case Tokens.textheight
                 temp = ZWinForm.GetTextHeight(getstringvalue(curprog, 0))
-            Case 71
+            Case Tokens.textwidth
                 temp = ZWinForm.GetTextWidth(getstringvalue(curprog, 0))
             Case Else
                 GoTo 2
@@ -523,16 +523,16 @@ getwithpeek:
 getwithpeekf:
         temp2 = curprog.getcodeinc
         Select Case temp2
-            Case 663
+            Case tSOCKDATA
                 temp = procsockdata(curprog)
                 GoTo 3
-            Case 666, 665
+            Case tSOCKSTATE, tSOCKERROR
                 temp = procsockdata2(curprog, temp2)
                 GoTo 3
-            Case 667
-                temp = procsockdata2(curprog, 667)
+            Case tSOCKBUFF
+                temp = procsockdata2(curprog, tSOCKBUFF)
                 GoTo 3
-            Case 668
+            Case tSOCKINPUT
                 arg1 = getvalue(curprog) ' get the index
                 ' A negative index is clamped to 0. An index above SocketIndex, or a slot whose
                 ' SocketUsed entry is 0, gives 0 without touching SocketsC.
@@ -541,10 +541,10 @@ getwithpeekf:
                 If SocketUsed(arg1) = 0 Then temp = 0 : GoTo 3
                 temp = SocketsC(arg1).InputString
                 GoTo 3
-            Case 670
+            Case tSOCKQUICKCHECK
                 temp = procsockdata2(curprog, temp2)
                 GoTo 3
-            Case 671
+            Case tSOCKGETBYTE
                 arg1 = getvalue(curprog) ' get the index
                 If arg1 < 0 Then arg1 = 0
                 If arg1 > SocketIndex Then temp = 0 : GoTo 3
@@ -557,59 +557,59 @@ getwithpeekf:
 getwithpeekf1:
         temp2 = curprog.getcodeinc
         Select Case temp2
-            Case 525
+            Case tGPSDONE
                 temp = GPSDecode.GPSstatus
                 GoTo 3
-            Case 527
+            Case tGPSUTIME
                 temp = Val(GPSDecode.UTCTime)
                 GoTo 3
-            Case 528
+            Case tGPSUDATE
                 temp = Val(GPSDecode.UTCDate)
                 GoTo 3
-            Case 529
+            Case tGPSLATITUDE
                 temp = Val(GPSDecode.Latitude)
                 GoTo 3
-            Case 530
+            Case tGPSLONGITUDE
                 temp = Val(GPSDecode.Longitude)
                 GoTo 3
-            Case 532
+            Case tGPSLATITUDEHEM
                 temp = Val(GPSDecode.LatitudeHemisphere)
                 GoTo 3
-            Case 531
+            Case tGPSLONGITUDEHEM
                 temp = Val(GPSDecode.LongitudeHemisphere)
                 GoTo 3
-            Case 533
+            Case tGPSTIME
                 temp = Val(GPSDecode.LocalTime)
                 GoTo 3
-            Case 534
+            Case tGPSDATE
                 temp = Val(GPSDecode.LocalDate)
                 GoTo 3
-            Case 535
+            Case tGPSSATELLITES
                 temp = Val(GPSDecode.NumberOfSatellites)
                 GoTo 3
-            Case 536
+            Case tGPSALTITUDE
                 temp = Val(GPSDecode.Altitude)
                 GoTo 3
-            Case 537
+            Case tGPSCOURSE
                 temp = Val(GPSDecode.CourseOverGround)
                 GoTo 3
-            Case 538
+            Case tGPSSPEED
                 temp = Val(GPSDecode.SpeedOverGround)
                 GoTo 3
-            Case 539
+            Case tGPSUNITLAT
                 temp = GPSDecode.GPSunitlat
                 GoTo 3
-            Case 540
+            Case tGPSUNITLONG
                 temp = GPSDecode.GPSunitlong
                 GoTo 3
-            Case 541
+            Case tGPSLATITUDEDEC
                 temp = GPSDecode.GPSlatitudedec
                 GoTo 3
-            Case 542
+            Case tGPSLONGITUDEDEC
                 temp = GPSDecode.GPSlongitudedec
                 GoTo 3
 
-            Case 543
+            Case tGPSCALCDIST
                 ' Four integers are read in the order x1, y1, x2, y2 before the distance is
                 ' computed.
                 x1 = getvalue(curprog)
@@ -624,19 +624,19 @@ getwithpeekf1:
 getwithpeekg:
         temp2 = curprog.getcodeinc
         Select Case temp2
-            Case 680
+            Case tREGCREATEKEY
                 temp = runregcreate(curprog)
                 GoTo 3
-            Case 681
+            Case tREGDELETEKEY
                 temp = runregdelete(curprog)
                 GoTo 3
-            Case 683
+            Case tREGGETVALUE
                 temp = runreggetvalue(curprog)
                 GoTo 3
-            Case 682
+            Case tREGSETVALUE
                 temp = runregsetvalue(curprog)
                 GoTo 3
-            Case 684
+            Case tREGDELETEVALUE
                 temp = runregdeletevalue(curprog)
                 GoTo 3
             Case Else
