@@ -7,7 +7,7 @@ Partial Module Engine
     ''' one word and runs through runcomI. Returns open's 1 or 0, or runcomI's result.
     ''' </summary>
     Public Function doruncom(ByVal curprog As EngineObj.progdef, ByVal mode As Integer) As Integer
-        Dim tcodeinc As Integer = 500
+        Dim tcodeinc As Integer = tCOMOPEN
         Dim comport As Integer
         Dim tms As Integer
 
@@ -15,13 +15,13 @@ Partial Module Engine
 
         Select Case tcodeinc
 
-            Case 500            'tCOMOPEN
+            Case tCOMOPEN
                 Return proccomopen(curprog, mode)
 
-            Case 508            'tCOMSETTINGS
+            Case tCOMSETTINGS
                 proccomsettings(curprog)
 
-            Case 520            'tCOMBREAK
+            Case tCOMBREAK
                 comport = getvalue(curprog, 0)
                 tms = getvalue(curprog, 0)
                 If (comport < 1) Then comport = 1

@@ -13,12 +13,10 @@ Partial Module Engine
         Dim tcmd As Integer = curprog.getcodeinc
         Dim tdb As Integer = getvalue(curprog, 0)
         Dim tnum As Integer
-        Dim tstr As String
         If KRDBIO(tdb) Is Nothing Then KRDBIO(tdb) = New KRDB
         Select Case tcmd
             Case tKRDBOPEN
-                tstr = procpath(getstringvalue(curprog, 0))
-                Return KRDBIO(tdb).OpenDatabase(tstr, System.IO.FileMode.OpenOrCreate).ToString
+                Return KRDBIO(tdb).OpenDatabase(procpath(getstringvalue(curprog, 0)), System.IO.FileMode.OpenOrCreate).ToString
             Case tKRDBCLOSE
                 KRDBIO(tdb).CloseDatabase()
                 KRDBIO(tdb).Reset()

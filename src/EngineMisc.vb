@@ -10,7 +10,7 @@ Partial Module Engine
     ''' </summary>
     Public Function doruntimer(ByVal curprog As EngineObj.progdef) As Long
         Dim n As Integer = getvalue(curprog, 0)
-        Return CLng(Now.Ticks / 10000) - zeustimers(n)
+        Return CLng(Now.Ticks / TimeSpan.TicksPerMillisecond) - zeustimers(n)
     End Function
 
     ''' <summary>
@@ -18,7 +18,7 @@ Partial Module Engine
     ''' </summary>
     Public Sub doruncleartimer(ByVal curprog As EngineObj.progdef)
         Dim n As Integer = getvalue(curprog, 0)
-        zeustimers(n) = CLng(Now.Ticks / 10000)
+        zeustimers(n) = CLng(Now.Ticks / TimeSpan.TicksPerMillisecond)
     End Sub
 
     ''' <summary>

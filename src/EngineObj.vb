@@ -184,9 +184,7 @@ Module EngineObj
         ''' The code word is an index into the float literal pool, not a variable index.
         ''' </summary>
         Public Function readfloatliteralvalue() As Single
-            Dim varbindex As Integer
-            varbindex = getcodeinc()
-            readfloatliteralvalue = floatstorage(varbindex)
+            readfloatliteralvalue = floatstorage(getcodeinc())
         End Function
         Public Function readfloatvarbvalue(Optional ByVal mode As Integer = 0) As Single
             Dim varbindex As Integer
@@ -231,9 +229,7 @@ Module EngineObj
             End If
         End Function
         Public Function readstringliteralvalue() As String
-            Dim varbindex As Integer
-            varbindex = getcodeinc()
-            readstringliteralvalue = stringstorage(varbindex)
+            readstringliteralvalue = stringstorage(getcodeinc())
         End Function
         Public Function readstringvarbvalue(Optional ByVal mode As Integer = 0) As String
             Dim varbindex As Integer

@@ -10,20 +10,20 @@ Partial Module Engine
         Dim subop As Integer = curprog.getcodeinc
         Dim n As Integer = getvalue(curprog, 0)
         Select Case subop
-            Case 660
+            Case tSOCKCON
                 Dim host As String = getstringvalue(curprog, 0)
                 Dim port As Integer = getvalue(curprog, 0)
                 SocketUsed(n) = 1
                 SocketsC(n).Connect(host, port)
-            Case 661
+            Case tSOCKLIS
                 Dim port As Integer = getvalue(curprog, 0)
                 SocketUsed(n) = 1
                 SocketsC(n).Listen(port)
-            Case 662
+            Case tSOCKCLOSE
                 SocketsC(n).SockClose()
-            Case 664
+            Case tSOCKOUTPUT
                 SocketsC(n).Output(getstringvalue(curprog, 0))
-            Case 669
+            Case tSOCKCLEARE
                 SocketsC(n).LastError = 0
         End Select
         Return SocketsC(n).State
@@ -33,8 +33,7 @@ Partial Module Engine
     ''' Sub-op 663, already read. Operand: v socket number. Gives the text received (InputString).
     ''' </summary>
     Public Function procsockdata(ByVal curprog As EngineObj.progdef) As String
-        Dim n As Integer = getvalue(curprog, 0)
-        Return SocketsC(n).InputString
+        Return SocketsC(getvalue(curprog, 0)).InputString
     End Function
 
     ''' <summary>
@@ -44,13 +43,13 @@ Partial Module Engine
     Public Function procsockdata2(ByVal curprog As EngineObj.progdef, ByVal code As Integer) As Int32
         Dim n As Integer = getvalue(curprog, 0)
         Select Case code
-            Case 665
+            Case tSOCKERROR
                 Return SocketsC(n).LastError
-            Case 666
+            Case tSOCKSTATE
                 Return SocketsC(n).State
-            Case 667
+            Case tSOCKBUFF
                 Return SocketsC(n).Waiting
-            Case 670
+            Case tSOCKQUICKCHECK
                 Return SocketsC(n).QuickCheck
         End Select
         Return 0

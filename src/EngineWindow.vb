@@ -36,78 +36,78 @@ Partial Module Engine
             SetForm()
         End If
         Select Case op
-            Case 550, 554, 555
+            Case tWINDOWBUTTON, tWINDOWLABEL, tWINDOWTEXTBOX
                 i = getvalue(curprog, 0)
                 x = getvalue(curprog, 0)
                 y = getvalue(curprog, 0)
                 w = getvalue(curprog, 0)
                 h = getvalue(curprog, 0)
                 s = getstringvalue(curprog, 0)
-                If op = 550 Then ZWinForm.ZeusAddButton(i, x, y, w, h, s)
-                If op = 554 Then ZWinForm.ZeusAddLabel(i, x, y, w, h, s)
-                If op = 555 Then ZWinForm.ZeusAddTextBox(i, x, y, w, h, s)
-            Case 552
+                If op = tWINDOWBUTTON Then ZWinForm.ZeusAddButton(i, x, y, w, h, s)
+                If op = tWINDOWLABEL Then ZWinForm.ZeusAddLabel(i, x, y, w, h, s)
+                If op = tWINDOWTEXTBOX Then ZWinForm.ZeusAddTextBox(i, x, y, w, h, s)
+            Case tFORMCLS
                 ZWinForm.cls()
-            Case 553
+            Case tFORMNEW
                 resetform()
-            Case 556
+            Case tFORMPRINT
                 s = getstringvalue(curprog, 0)
                 x = getvalue(curprog, 0)
                 y = getvalue(curprog, 0)
                 ZWinForm.DrawText(s, x, y)
-            Case 570
+            Case tFORMDRAWTEXT
                 s = getstringvalue(curprog, 0)
                 x = getvalue(curprog, 0)
                 y = getvalue(curprog, 0)
                 ZWinForm.DrawText2(s, x, y)
-            Case 557
+            Case tFORMBGCOLOR
                 ZWinForm.FormBGColor = getcolor(curprog)
-            Case 558
+            Case tFORMTEXTCOLOR
                 ZWinForm.FormTextColor = getcolor(curprog)
-            Case 565
+            Case tFORMPEN
                 ZWinForm.FormPenColor = getcolor(curprog)
-            Case 566
+            Case tFORMBRUSH
                 ZWinForm.FormBrushColor = getcolor(curprog)
-            Case 559
+            Case tFORMFONT
                 s = getstringvalue(curprog, 0)
                 Dim size As Single = getfloatvalue(curprog, 0)
                 Dim style As Integer = getvalue(curprog, 0)
                 ZWinForm.curfont = New Drawing.Font(s, size, CType(style, FontStyle), GraphicsUnit.Pixel)
-            Case 560 To 564, 584 To 588
-                If op >= 584 Then i = getvalue(curprog, 0)
+            Case tFORMLINE To tFORMFILLELLIPSE, tBITMAPLINE To tBITMAPFILLELLIPSE
+                If op >= tBITMAPLINE Then i = getvalue(curprog, 0)
                 x = getvalue(curprog, 0)
                 y = getvalue(curprog, 0)
                 w = getvalue(curprog, 0)
                 h = getvalue(curprog, 0)
                 Select Case op
-                    Case 560
+                    Case tFORMLINE
                         ZWinForm.Line(x, y, w, h)
-                    Case 561
+                    Case tFORMRECTANGLE
                         ZWinForm.Rectangle(x, y, w, h)
-                    Case 562
+                    Case tFORMFILLRECTANGLE
                         ZWinForm.FillRectangle(x, y, w, h)
-                    Case 563
+                    Case tFORMELLIPSE
                         ZWinForm.Ellipse(x, y, w, h)
-                    Case 564
+                    Case tFORMFILLELLIPSE
                         ZWinForm.FillEllipse(x, y, w, h)
-                    Case 584
+                    Case tBITMAPLINE
                         ZWinForm.Line(i, x, y, w, h)
-                    Case 585
+                    Case tBITMAPRECTANGLE
                         ZWinForm.Rectangle(i, x, y, w, h)
-                    Case 586
+                    Case tBITMAPFILLRECTANGLE
                         ZWinForm.FillRectangle(i, x, y, w, h)
-                    Case 587
+                    Case tBITMAPELLIPSE
                         ZWinForm.Ellipse(i, x, y, w, h)
-                    Case 588
+                    Case tBITMAPFILLELLIPSE
                         ZWinForm.FillEllipse(i, x, y, w, h)
                 End Select
-            Case 567
+            Case tFORMUPDATEAUTOON
                 ZWinForm.UpdateAuto = 1
-            Case 568
+            Case tFORMUPDATEAUTOOFF
                 ZWinForm.UpdateAuto = 0
-            Case 569
+            Case tFORMUPDATE
                 ZWinForm.BlitScreen()
-            Case 571
+            Case tFORMLOADBITMAP
                 i = getvalue(curprog, 0)
                 s = getstringvalue(curprog, 0)
                 If curprog.cmdstat <> 0 Then
@@ -123,65 +123,65 @@ Partial Module Engine
                     Exit Sub
                 End If
                 ZWinForm.ZeusAddBitmap(i, x, y, w, h, getvalue(curprog, 0), getvalue(curprog, 0), getvalue(curprog, 0), getvalue(curprog, 0), s)
-            Case 572
+            Case tFORMDRAWBITMAP
                 i = getvalue(curprog, 0)
                 x = getvalue(curprog, 0)
                 y = getvalue(curprog, 0)
                 ZWinForm.DrawBitmap(i, x, y)
-            Case 583
+            Case tBITMAPDRAWBITMAP
                 h = getvalue(curprog, 0)
                 i = getvalue(curprog, 0)
                 x = getvalue(curprog, 0)
                 y = getvalue(curprog, 0)
                 ZWinForm.DrawBitmap(h, i, x, y)
-            Case 573
+            Case tFORMBITMAPCOLOR
                 i = getvalue(curprog, 0)
                 Dim c As Color = getcolor(curprog)
                 ZWinForm.SetBitmapColor(i, c.R, c.G, c.B)
-            Case 574
+            Case tFORMBITMAPCOLORCLEAR
                 ZWinForm.ClearBitmapColor(getvalue(curprog, 0))
-            Case 575, 576, 580
-                If op <> 580 Then i = getvalue(curprog, 0)
+            Case tFORMBITMAPSOURCE, tFORMBITMAPTARGET, tFORMUPDATEBITMAP
+                If op <> tFORMUPDATEBITMAP Then i = getvalue(curprog, 0)
                 x = getvalue(curprog, 0)
                 y = getvalue(curprog, 0)
                 w = getvalue(curprog, 0)
                 h = getvalue(curprog, 0)
-                If op = 575 Then ZWinForm.SetBitmapSource(i, x, y, w, h)
-                If op = 576 Then ZWinForm.SetBitmapTarget(i, x, y, w, h)
-                If op = 580 Then ZWinForm.BlitScreen(x, y, w, h)
-            Case 581
+                If op = tFORMBITMAPSOURCE Then ZWinForm.SetBitmapSource(i, x, y, w, h)
+                If op = tFORMBITMAPTARGET Then ZWinForm.SetBitmapTarget(i, x, y, w, h)
+                If op = tFORMUPDATEBITMAP Then ZWinForm.BlitScreen(x, y, w, h)
+            Case tFORMSETTINGS
                 Do
                     Select Case curprog.getcodeinc
-                        Case 0
+                        Case twinendargs
                             Exit Do
-                        Case 1
+                        Case twordwrapon
                             ZWinForm.tWordWrap = True
-                        Case 2
+                        Case twordwrapoff
                             ZWinForm.tWordWrap = False
-                        Case 3
+                        Case talignleft
                             ZWinForm.tAlign = HorizontalAlignment.Left
                             ZWinForm.tAlignL = ContentAlignment.TopLeft
-                        Case 4
+                        Case taligncenter
                             ZWinForm.tAlign = HorizontalAlignment.Center
                             ZWinForm.tAlignL = ContentAlignment.TopCenter
-                        Case 5
+                        Case talignright
                             ZWinForm.tAlign = HorizontalAlignment.Right
                             ZWinForm.tAlignL = ContentAlignment.TopRight
-                        Case 6
+                        Case tmultilineon
                             ZWinForm.tMultiLine = True
-                        Case 7
+                        Case tmultilineoff
                             ZWinForm.tMultiLine = False
-                        Case 8
+                        Case tscrollnone
                             ZWinForm.tScroll = ScrollBars.None
-                        Case 9
+                        Case tscrollhoriz
                             ZWinForm.tScroll = ScrollBars.Horizontal
-                        Case 10
+                        Case tscrollvert
                             ZWinForm.tScroll = ScrollBars.Vertical
-                        Case 11
+                        Case tscrollboth
                             ZWinForm.tScroll = ScrollBars.Both
                     End Select
                 Loop
-            Case 582
+            Case tFORMMENU
                 i = getvalue(curprog, 0)
                 s = getstringvalue(curprog, 0)
                 Dim items() As MenuItem = {ZeusWindowForm.MI1, ZeusWindowForm.MI2, ZeusWindowForm.MI3, ZeusWindowForm.MI4, ZeusWindowForm.MI5,
@@ -202,50 +202,50 @@ Partial Module Engine
                     Case 25
                         ZeusMenuFlags(25) = 1
                 End Select
-            Case 589
+            Case tBITMAPDRAWTEXT
                 i = getvalue(curprog, 0)
                 s = getstringvalue(curprog, 0)
                 x = getvalue(curprog, 0)
                 y = getvalue(curprog, 0)
                 ZWinForm.DrawText2(i, s, x, y)
-            Case 590
+            Case tFORMCREATEBITMAP
                 i = getvalue(curprog, 0)
                 w = getvalue(curprog, 0)
                 h = getvalue(curprog, 0)
                 ZWinForm.ZeusCreateBitMap(i, w, h)
-            Case 591
+            Case tBITMAPFILL
                 i = getvalue(curprog, 0)
                 Dim c As Color = getcolor(curprog)
                 ZWinForm.BitmapFill(i, c.R, c.G, c.B)
-            Case 597
+            Case tFORMRES
                 w = getvalue(curprog, 0)
                 h = getvalue(curprog, 0)
                 ZWinForm.SetRes(w, h)
                 ZeusWindowForm.ClientSize = New Size(ZWinForm.sizex, ZeusWindowForm.ClientSize.Height)
                 ZeusWindowForm.Height = ZWinForm.sizey + 52
-            Case 598
+            Case tFORMPOS
                 x = getvalue(curprog, 0)
                 y = getvalue(curprog, 0)
                 ZeusWindowForm.Location = New Point(x, y)
-            Case 599
+            Case tFORMBITMAPSAVE
                 i = getvalue(curprog, 0)
                 s = getstringvalue(curprog, 0)
                 ZWinForm.SaveBitMap(i, procpath(s), getvalue(curprog, 0))
-            Case 600
+            Case tFORMTEXTBOXSELECTION
                 i = getvalue(curprog, 0)
                 x = getvalue(curprog, 0)
                 w = getvalue(curprog, 0)
                 ZWinForm.ZeusTextBoxArray(i).SelectionStart = x
                 ZWinForm.ZeusTextBoxArray(i).SelectionLength = w
-            Case 601
+            Case tFORMCREATEPOLY
                 ZWinForm.ZeusCreatePoly(getvalue(curprog, 0))
-            Case 602
+            Case tFORMADDPOINT
                 i = getvalue(curprog, 0)
                 x = getvalue(curprog, 0)
                 y = getvalue(curprog, 0)
                 ZWinForm.ZeusAddPoint(i, x, y)
-            Case 603 To 606
-                If op >= 605 Then h = getvalue(curprog, 0)
+            Case tFORMDRAWPOLY To tBITMAPDRAWFILLPOLY
+                If op >= tBITMAPDRAWPOLY Then h = getvalue(curprog, 0)
                 i = getvalue(curprog, 0)
                 Dim offset As Boolean = curprog.cmdstat = 0
                 If offset Then
@@ -253,22 +253,22 @@ Partial Module Engine
                     y = getvalue(curprog, 0)
                 End If
                 Select Case op
-                    Case 603
+                    Case tFORMDRAWPOLY
                         If offset Then ZWinForm.DrawPoly(i, x, y) Else ZWinForm.DrawPoly(i)
-                    Case 604
+                    Case tFORMDRAWFILLPOLY
                         If offset Then ZWinForm.DrawfillPoly(i, x, y) Else ZWinForm.DrawfillPoly(i)
-                    Case 605
+                    Case tBITMAPDRAWPOLY
                         If offset Then ZWinForm.BitMapDrawPoly(h, i, x, y) Else ZWinForm.BitMapDrawPoly(h, i)
-                    Case 606
+                    Case tBITMAPDRAWFILLPOLY
                         If offset Then ZWinForm.BitMapDrawfillPoly(h, i, x, y) Else ZWinForm.BitMapDrawfillPoly(h, i)
                 End Select
-            Case 607
+            Case tPOLYPEN
                 i = getvalue(curprog, 0)
                 ZWinForm.PolyPenColor(i) = getcolor(curprog)
-            Case 608
+            Case tPOLYBRUSH
                 i = getvalue(curprog, 0)
                 ZWinForm.PolyBrushColor(i) = getcolor(curprog)
-            Case 613
+            Case tFORMLOADBITMAPR
                 i = getvalue(curprog, 0)
                 s = getstringvalue(curprog, 0)
                 s2 = getstringvalue(curprog, 0)

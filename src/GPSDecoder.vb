@@ -33,7 +33,6 @@ Public Class GPSdecoder
     Public ReadOnly Property GPSlatitudedec() As Integer
         Get
             SyncLock Me
-                Dim decimal_latitude As Integer
                 Dim d_latitudedegree As String
                 Dim d_latitudeminute As String
                 Dim unit_latitude As Double
@@ -43,9 +42,7 @@ Public Class GPSdecoder
 
                     unit_latitude = Val(d_latitudedegree) + (Val(d_latitudeminute) / 60)
 
-                    decimal_latitude = unit_latitude * 1000000
-
-                    GPSlatitudedec = decimal_latitude
+                    GPSlatitudedec = unit_latitude * 1000000
                 Else
                     GPSlatitudedec = 0
                 End If
@@ -62,7 +59,6 @@ Public Class GPSdecoder
                 Dim d_longitudedegree As String
                 Dim d_longitudeminute As String
                 Dim unit_longitude As Double
-                Dim decimal_longitude As Integer
 
                 If Len(m_Longitude) > 8 Then
                     d_longitudedegree = Mid(m_Longitude, 1, 3)
@@ -70,9 +66,7 @@ Public Class GPSdecoder
 
                     unit_longitude = Val(d_longitudedegree) + (Val(d_longitudeminute) / 60)
 
-                    decimal_longitude = unit_longitude * 1000000
-
-                    GPSlongitudedec = decimal_longitude
+                    GPSlongitudedec = unit_longitude * 1000000
                 Else
                     GPSlongitudedec = 0
                 End If
@@ -433,8 +427,6 @@ Public Class GPSdecoder
     ''' The date separator is captured once, from the culture current at construction.
     ''' </summary>
     Public Sub New()
-        Dim CurrentCulture As System.Globalization.CultureInfo
-        CurrentCulture = System.Globalization.CultureInfo.CurrentCulture
-        m_DateSeparator = CurrentCulture.DateTimeFormat.DateSeparator
+        m_DateSeparator = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator
     End Sub
 End Class

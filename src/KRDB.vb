@@ -254,7 +254,7 @@ Public Class KRDB
         ' The loop bound is evaluated once, before the first status read.
         For i = 1 To RecordCount
             If GetRecordStatus(i) = False Then 'Found one no thanks to success
-                RecordWrite.BaseStream.Seek(RecordLen * i - RecordLen, 0)
+                RecordWrite.BaseStream.Seek(RecordLen * i - RecordLen, System.IO.SeekOrigin.Begin)
                 ' The fields follow at the current stream position. The write order here must
                 ' match the read order in ReadRecord.
                 RecordWrite.Write(CurRecord)
@@ -264,7 +264,7 @@ Public Class KRDB
         Next
         If rs = 0 Then
             rs = RecordCount + 1
-            RecordWrite.BaseStream.Seek(0, 2)
+            RecordWrite.BaseStream.Seek(0, System.IO.SeekOrigin.End)
             RecordWrite.Write(CurRecord)
         End If
         For i = 0 To FieldIndex - 1
@@ -291,7 +291,7 @@ Public Class KRDB
         If FileOpen = False Then
             Exit Sub
         End If
-        RecordWrite.BaseStream.Seek(0, 2)
+        RecordWrite.BaseStream.Seek(0, System.IO.SeekOrigin.End)
         RecordWrite.Write(CurRecord)
         With Me
             For i = 0 To FieldIndex - 1
@@ -316,7 +316,7 @@ Public Class KRDB
         End If
         ' Records are numbered from 1. Record n starts at RecordLen * (n - 1), so with RecordLen
         ' 20, record 3 starts at byte 40.
-        RecordWrite.BaseStream.Seek(RecordLen * Record - RecordLen, 0)
+        RecordWrite.BaseStream.Seek(RecordLen * Record - RecordLen, System.IO.SeekOrigin.Begin)
         ' Writing status 1 also makes a deleted record live again.
         RecordWrite.Write(CurRecord)
         With Me
@@ -381,7 +381,7 @@ Public Class KRDB
                     S = CurRecordStrings(i)
                     ' Removes the NUL padding. NUL characters stored in the value itself are
                     ' removed too.
-                    CurRecordStrings(i) = Replace(CStr(Me.RecordRead.ReadString), Chr(0), "")
+                    CurRecordStrings(i) = Replace(Me.RecordRead.ReadString, Chr(0), "")
                 Case 2
                     CurRecordIntegers(i) = Me.RecordRead.ReadInt32
                 Case 3
@@ -396,7 +396,7 @@ Public Class KRDB
         If FileOpen = False Then
             Return False
         End If
-        RecordRead.BaseStream.Seek(RecordLen * Record - RecordLen, 0)
+        RecordRead.BaseStream.Seek(RecordLen * Record - RecordLen, System.IO.SeekOrigin.Begin)
         ' Record must not exceed RecordCount, or ReadByte throws at the end of the file.
         RecStatus = RecordRead.ReadByte
         If RecStatus = 0 Then
@@ -411,7 +411,7 @@ Public Class KRDB
         If FileOpen = False Then
             Exit Sub
         End If
-        RecordWrite.BaseStream.Seek(RecordLen * Record - RecordLen, 0)
+        RecordWrite.BaseStream.Seek(RecordLen * Record - RecordLen, System.IO.SeekOrigin.Begin)
         ' Only the status byte changes. The field bytes stay until AddCurrentRecord reuses the
         ' slot.
         RecordWrite.Write(NewStatus)
@@ -423,7 +423,7 @@ Public Class KRDB
             End If
             ' Leaves the stream at the end of the file, so every reader or writer seeks before
             ' using it.
-            RecordRead.BaseStream.Seek(0, 2)
+            RecordRead.BaseStream.Seek(0, System.IO.SeekOrigin.End)
             ' A 60-byte file with RecordLen 20 gives 3.
             Return (CInt(RecordRead.BaseStream.Position / RecordLen))
         End Get
@@ -431,11 +431,11 @@ Public Class KRDB
     Public Property Index(ByVal IDXNum As Int32) As Int32
         Get
             ' The index file is a flat array of Int32 numbered from 1, so entry 3 is at byte 8.
-            IDXRead.BaseStream.Seek(4 * IDXNum - 4, 0)
+            IDXRead.BaseStream.Seek(4 * IDXNum - 4, System.IO.SeekOrigin.Begin)
             Index = IDXRead.ReadInt32
         End Get
         Set(ByVal Value As Int32)
-            IDXWrite.BaseStream.Seek(4 * IDXNum - 4, 0)
+            IDXWrite.BaseStream.Seek(4 * IDXNum - 4, System.IO.SeekOrigin.Begin)
             IDXWrite.Write(Value)
         End Set
     End Property
