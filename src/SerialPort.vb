@@ -15,7 +15,7 @@ Public Class SerialPort
     ''' <summary>
     ''' Holds the DCB stop-bit code; 0 means one stop bit.
     ''' </summary>
-    Private m_StopBits As Byte = 0
+    Private m_StopBits As Byte = StopbitValue.STOPBITS_1
     Private m_BaudRate As Int32 = RATE_115200
     Private m_TXBufferSize As Int32 = 5000
     Private m_RXBufferSize As Int32 = 5000
@@ -289,7 +289,7 @@ Public Class SerialPort
     ''' 0 to 4 map to NONE, ODD, EVEN, MARK and SPACE, the same codes the DCB Parity field uses.
     ''' </summary>
     Public Function Parity(ByVal Value As Int32) As Integer
-        If Value < 0 Or Value > 4 Then
+        If Value < NONE Or Value > SPACE Then
             Throw New Exception("Invalid parity.")
         End If
         m_Parity = Value
@@ -505,7 +505,7 @@ Public Class SerialPort
     ''' </summary>
     Public Sub uptdatebuffers()
         If m_Handle <> -1 Then
-            Dim retval As Int32 = SetupComm(m_Handle, m_RXBufferSize, m_TXBufferSize)
+            SetupComm(m_Handle, m_RXBufferSize, m_TXBufferSize)
         End If
     End Sub
 
@@ -520,7 +520,7 @@ Public Class SerialPort
             timeoutstructure.ReadTotalTimeoutConstant = Timeout
             timeoutstructure.WriteTotalTimeoutMultiplier = 10
             timeoutstructure.WriteTotalTimeoutConstant = 100
-            Dim Retval As Int32 = SetCommTimeouts(m_Handle, timeoutstructure)
+            SetCommTimeouts(m_Handle, timeoutstructure)
         End If
     End Sub
 
@@ -545,7 +545,7 @@ Public Class SerialPort
         If m_Handle <> -1 Then
             ' The handle is synchronous, so this blocks until the data is written or the write
             ' timeout of 10 ms per byte plus 100 ms runs out.
-            Dim Retval As Int32 = WriteFile(m_Handle, Value, Value.Length, WriteCount, Overlap)
+            WriteFile(m_Handle, Value, Value.Length, WriteCount, Overlap)
         End If
     End Sub
 
@@ -585,7 +585,7 @@ Public Class SerialPort
             m_Handle = CreateFile(PortName, GENERIC_READ Or GENERIC_WRITE, 0, 0, OPEN_EXISTING, 0, 0)
 
             ' test for failure
-            If m_Handle <> -1 Then
+            If m_Handle <> INVALID_HANDLE_VALUE Then
                 ' Set the state of the comms resource
                 UpdateCommState()
                 ' Lines switched on while the port was closed are raised now; lines left off keep
@@ -615,12 +615,10 @@ Public Class SerialPort
     ''' appears in m_RxBuffer, and with OpenMode 1 the read thread draws from the same queue.
     ''' </summary>
     Public Function sendwaitbyte(ByVal tstring As String, ByVal tDelay As Int32) As Integer
-        Dim Retval As Int32 = -1
         Dim ReadLen As Int32 = 0
         Dim ReadBuff(10) As Byte
         Dim Overlap As New OVERLAPPED
         Dim StartTicks, runtics As Int32
-        Dim NowTime As DateTime
         Dim SendBuffer() As Byte
         Dim X As Int32
         Dim WriteCount As Int32 = 0
@@ -634,25 +632,24 @@ Public Class SerialPort
             SendBuffer(X - 1) = Asc(Mid(tstring, X, 1))
         Next
         If m_Handle <> -1 Then
-            Dim Retval2 As Int32 = WriteFile(m_Handle, SendBuffer, SendBuffer.Length, WriteCount, Overlap)
+            WriteFile(m_Handle, SendBuffer, SendBuffer.Length, WriteCount, Overlap)
         End If
-        NowTime = DateAndTime.Now
         ' Gives a millisecond count since the tick value in EngineObj.globaltics. DateTime ticks
-        ' are 100 ns, so dividing by 10000 gives ms, and tDelay is a millisecond limit.
-        StartTicks = (NowTime.Ticks - EngineObj.globaltics) / 10000
+        ' are 100 ns, so dividing by TimeSpan.TicksPerMillisecond gives ms, and tDelay is a
+        ' millisecond limit.
+        StartTicks = (DateAndTime.Now.Ticks - EngineObj.globaltics) / TimeSpan.TicksPerMillisecond
         ' Leaving through Engine.StopEngine returns 0, the Integer default, not the -1 used for a
         ' timeout.
         Do
             ' Each ReadFile returns after at most Timeout ms with nothing read. The real wait can
             ' therefore pass tDelay by about Timeout plus 1 ms: with tDelay 100 and Timeout 10 it
             ' can last roughly 111 ms.
-            Retval = ReadFile(m_Handle, ReadBuff, 1, ReadLen, Overlap)
+            ReadFile(m_Handle, ReadBuff, 1, ReadLen, Overlap)
             ' observed on xp machines that the CPU usage of VB6 application is 50-60% if
             ' a busy wait is used Here. Including the Sleep(1) function makes CPU usage fine.
             If Engine.StopEngine = 1 Then Exit Function
             If ReadLen >= 1 Then Exit Do
-            NowTime = DateAndTime.Now
-            runtics = (NowTime.Ticks - EngineObj.globaltics) / 10000
+            runtics = (DateAndTime.Now.Ticks - EngineObj.globaltics) / TimeSpan.TicksPerMillisecond
             If runtics - StartTicks > tDelay Then
                 Return -1
             End If
@@ -667,20 +664,19 @@ Public Class SerialPort
     ''' m_Handle at -1 nothing is read, and the call ends with -1 after tDelay ms.
     ''' </summary>
     Public Function waitbyte(ByVal tDelay As Int32) As Integer
-        Dim Retval As Int32 = -1
         Dim ReadLen As Int32 = 0
         Dim ReadBuff(10) As Byte
         Dim Overlap As New OVERLAPPED
         Dim StartTicks, runtics As Int32
 
-        StartTicks = (DateAndTime.Now.Ticks - EngineObj.globaltics) / 10000
+        StartTicks = (DateAndTime.Now.Ticks - EngineObj.globaltics) / TimeSpan.TicksPerMillisecond
         Do
-            Retval = ReadFile(m_Handle, ReadBuff, 1, ReadLen, Overlap)
+            ReadFile(m_Handle, ReadBuff, 1, ReadLen, Overlap)
             ' observed on xp machines that the CPU usage of VB6 application is 50-60% if
             ' a busy wait is used Here. Including the Sleep(1) function makes CPU usage fine.
             If Engine.StopEngine = 1 Then Exit Function
             If ReadLen >= 1 Then Exit Do
-            runtics = (DateAndTime.Now.Ticks - EngineObj.globaltics) / 10000
+            runtics = (DateAndTime.Now.Ticks - EngineObj.globaltics) / TimeSpan.TicksPerMillisecond
             If runtics - StartTicks > tDelay Then
                 Return -1
             End If
@@ -695,7 +691,6 @@ Public Class SerialPort
     ''' of the send, or -1 is returned.
     ''' </summary>
     Public Function sendwaitword(ByVal tstring As String, ByVal tvalue As Int32) As Integer
-        Dim Retval As Int32 = -1
         Dim ReadLen As Int32 = 0
         Dim ReadBuff(m_RXBufferSize - 1) As Byte
         Dim ckarray(3) As Int32
@@ -704,7 +699,6 @@ Public Class SerialPort
 
         Dim Overlap As New OVERLAPPED
         Dim StartTicks, runtics As Int32
-        Dim NowTime As DateTime
         Dim SendBuffer() As Byte
         Dim X As Int32
         Dim WriteCount As Int32 = 0
@@ -718,21 +712,19 @@ Public Class SerialPort
             SendBuffer(X - 1) = Asc(Mid(tstring, X, 1))
         Next
         If m_Handle <> -1 Then
-            Dim Retval2 As Int32 = WriteFile(m_Handle, SendBuffer, SendBuffer.Length, WriteCount, Overlap)
+            WriteFile(m_Handle, SendBuffer, SendBuffer.Length, WriteCount, Overlap)
         End If
 
-        NowTime = DateAndTime.Now
-        StartTicks = (NowTime.Ticks - EngineObj.globaltics) / 10000
+        StartTicks = (DateAndTime.Now.Ticks - EngineObj.globaltics) / TimeSpan.TicksPerMillisecond
         Do
-            Retval = ReadFile(m_Handle, ReadBuff, 1, ReadLen, Overlap)
+            ReadFile(m_Handle, ReadBuff, 1, ReadLen, Overlap)
             ' observed on xp machines that the CPU usage of VB6 application is 50-60% if
             ' a busy wait is used Here. Including the Sleep(1) function makes CPU usage fine.
 
             If Engine.StopEngine = 1 Then Exit Function
 
             If ReadLen < 1 Then
-                NowTime = DateAndTime.Now
-                runtics = (NowTime.Ticks - EngineObj.globaltics) / 10000
+                runtics = (DateAndTime.Now.Ticks - EngineObj.globaltics) / TimeSpan.TicksPerMillisecond
 
                 If runtics - StartTicks > tvalue Then
                     Return -1
@@ -764,7 +756,6 @@ Public Class SerialPort
     ''' Works like sendwaitword without sending or purging, with the same little-endian result.
     ''' </summary>
     Public Function waitword(ByVal tvalue As Int32) As Integer
-        Dim Retval As Int32 = -1
         Dim ReadLen As Int32 = 0
         Dim ReadBuff(m_RXBufferSize - 1) As Byte
         Dim ckarray(3) As Int32
@@ -774,16 +765,16 @@ Public Class SerialPort
         Dim Overlap As New OVERLAPPED
         Dim StartTicks, runtics As Int32
 
-        StartTicks = (DateAndTime.Now.Ticks - EngineObj.globaltics) / 10000
+        StartTicks = (DateAndTime.Now.Ticks - EngineObj.globaltics) / TimeSpan.TicksPerMillisecond
         Do
-            Retval = ReadFile(m_Handle, ReadBuff, 1, ReadLen, Overlap)
+            ReadFile(m_Handle, ReadBuff, 1, ReadLen, Overlap)
             ' observed on xp machines that the CPU usage of VB6 application is 50-60% if
             ' a busy wait is used Here. Including the Sleep(1) function makes CPU usage fine.
 
             If Engine.StopEngine = 1 Then Exit Function
 
             If ReadLen < 1 Then
-                runtics = (DateAndTime.Now.Ticks - EngineObj.globaltics) / 10000
+                runtics = (DateAndTime.Now.Ticks - EngineObj.globaltics) / TimeSpan.TicksPerMillisecond
 
                 If runtics - StartTicks > tvalue Then
                     Return -1
@@ -808,7 +799,6 @@ Public Class SerialPort
     ''' Waits up to tvalue ms in total for tbytes bytes and combines them most significant first.
     ''' </summary>
     Public Function waitforbyte(ByVal tvalue As Int32, ByVal tbytes As Int32) As Integer
-        Dim Retval As Int32 = -1
         Dim ReadLen As Int32 = 0
         Dim ReadBuff(m_RXBufferSize - 1) As Byte
         Dim ckarray(3) As Int32
@@ -818,16 +808,16 @@ Public Class SerialPort
         Dim Overlap As New OVERLAPPED
         Dim StartTicks, runtics As Int32
 
-        StartTicks = (DateAndTime.Now.Ticks - EngineObj.globaltics) / 10000
+        StartTicks = (DateAndTime.Now.Ticks - EngineObj.globaltics) / TimeSpan.TicksPerMillisecond
         Do
-            Retval = ReadFile(m_Handle, ReadBuff, 1, ReadLen, Overlap)
+            ReadFile(m_Handle, ReadBuff, 1, ReadLen, Overlap)
             ' observed on xp machines that the CPU usage of VB6 application is 50-60% if
             ' a busy wait is used Here. Including the Sleep(1) function makes CPU usage fine.
 
             If Engine.StopEngine = 1 Then Exit Function
 
             If ReadLen < 1 Then
-                runtics = (DateAndTime.Now.Ticks - EngineObj.globaltics) / 10000
+                runtics = (DateAndTime.Now.Ticks - EngineObj.globaltics) / TimeSpan.TicksPerMillisecond
 
                 If runtics - StartTicks > tvalue Then
                     Return -1
@@ -854,7 +844,6 @@ Public Class SerialPort
 
     Private Sub ReadThreadProc()
 
-        Dim Retval As Int32 = -1
         Dim ReadLen As Int32 = 0
         Dim ReadBuff(m_RXBufferSize - 1) As Byte
         Dim Overlap As New OVERLAPPED
@@ -872,7 +861,7 @@ Public Class SerialPort
             End If
             ' With any OpenMode other than 1, the thread stops reading but still collects line
             ' errors and sleeps.
-            If ReadMode = 1 Then Retval = ReadFile(m_Handle, ReadBuff, m_RXBufferSize, ReadLen, Overlap)
+            If ReadMode = 1 Then ReadFile(m_Handle, ReadBuff, m_RXBufferSize, ReadLen, Overlap)
 
             ' store what ever data we have
             If ReadLen > 0 Then
@@ -890,7 +879,7 @@ Public Class SerialPort
                         ' ER_RXOVERFLOW. The oldest bytes are dropped, never the new ones.
                         If newlen > m_RXBufferSize Then
                             ' flag buffer overflow
-                            m_Errors = m_Errors Or CommErrorFlags.RXOVER
+                            m_Errors = m_Errors Or ER_RXOVERFLOW
                             ' Copy what fits at the end of m_RxBuffer
                             Dim offset As Integer = m_RXBufferSize - ReadLen
                             ' Keeps the newest bytes when the cap is exceeded. The last offset
@@ -931,17 +920,15 @@ Public Class SerialPort
 
 
     Private Sub UpdateCommState()
-        ' The following are returns from Windows so must be Integers
-        Dim Retval As Int32
         Dim lptimeouts As COMMTIMEOUTS
         Dim myDCB As DCB
 
         ' Discards anything the driver queued before the new settings apply.
-        Retval = PurgeComm(m_Handle, PURGE_TXCLEAR Or PURGE_RXCLEAR)
+        PurgeComm(m_Handle, PURGE_TXCLEAR Or PURGE_RXCLEAR)
 
         ' Reading the current state first keeps every DCB field not set below, such as the
         ' XON/XOFF characters and limits, at the driver's values.
-        Retval = GetCommState(m_Handle, myDCB)
+        GetCommState(m_Handle, myDCB)
 
         ' SetBits only changes the parity-check and flow-control bits.
         SetBits(myDCB)  ' Now set DCB bits  Update byte size in DCB
@@ -951,10 +938,10 @@ Public Class SerialPort
         myDCB.BitRate = m_BaudRate       '           "    Baud Rate
 
         ' Update DCB from local DCB settings
-        Retval = SetCommState(m_Handle, myDCB)
+        SetCommState(m_Handle, myDCB)
 
         ' now set configurations in buffers
-        Retval = SetupComm(m_Handle, m_RXBufferSize, m_TXBufferSize)
+        SetupComm(m_Handle, m_RXBufferSize, m_TXBufferSize)
 
         ' Set the new timeouts
         lptimeouts.ReadIntervalTimeout = 0
@@ -964,7 +951,7 @@ Public Class SerialPort
         lptimeouts.ReadTotalTimeoutConstant = Timeout
         lptimeouts.WriteTotalTimeoutMultiplier = 10
         lptimeouts.WriteTotalTimeoutConstant = 100
-        Retval = SetCommTimeouts(m_Handle, lptimeouts)
+        SetCommTimeouts(m_Handle, lptimeouts)
     End Sub
 
 

@@ -23,9 +23,9 @@ Public Class ZeusForm
 
   Public tWordWrap As Boolean = False
   Public tMultiLine As Boolean = True
-  Public tAlign As HorizontalAlignment = 0
-  Public tAlignL As Drawing.ContentAlignment = 1
-  Public tScroll As ScrollBars = 0
+  Public tAlign As HorizontalAlignment = HorizontalAlignment.Left
+  Public tAlignL As Drawing.ContentAlignment = Drawing.ContentAlignment.TopLeft
+  Public tScroll As ScrollBars = ScrollBars.None
   Dim tg As Drawing.Graphics
   ''' <summary>
   ''' The initial size matches the size set in the constructor. SetRes replaces this bitmap.
@@ -568,8 +568,8 @@ Public Class ZeusForm
     Public Sub LoadBitmapResource(ByVal tresource As String, ByVal tfile As String)
       Try
         Dim astream As System.IO.Stream
-        Dim xtfile As String = System.Reflection.Assembly.Load(tresource).GetName().Name.ToString()
-        astream = System.Reflection.Assembly.Load(tresource).GetManifestResourceStream(xtfile + "." + tfile)
+        Dim asmname As String = System.Reflection.Assembly.Load(tresource).GetName().Name
+        astream = System.Reflection.Assembly.Load(tresource).GetManifestResourceStream(asmname + "." + tfile)
         If Not tg Is Nothing Then tg.Dispose()
         If imageloaded = 1 Then
           img.Dispose()
@@ -716,9 +716,9 @@ Public Class ZeusForm
     mFormTextColor = Drawing.Color.Black
     tWordWrap = False 'don't wrap text
     tMultiLine = True 'allow multuline text
-    tAlign = 0 'left justify text
-    tAlignL = 1 'left justify multiline text
-    tScroll = 0 'no scroling for multiline text
+    tAlign = HorizontalAlignment.Left 'left justify text
+    tAlignL = Drawing.ContentAlignment.TopLeft 'left justify multiline text
+    tScroll = ScrollBars.None 'no scroling for multiline text
     bmg.FillRectangle(BGBrush, 0, 0, sizex, sizey)
     Me.Font = New Drawing.Font("Courier New", 10.9!, Drawing.FontStyle.Regular, Drawing.GraphicsUnit.Pixel)
   End Sub
@@ -847,10 +847,10 @@ Public Class ZeusForm
   ''' layout width of 999999 keeps the text on one line.
   ''' </summary>
   Public Sub DrawText(ByVal wintext As String, ByVal winxpos As Integer, ByVal winypos As Integer)
-    Dim mystring As New Drawing.StringFormat
+    Dim strformat As New Drawing.StringFormat
     Dim TsizF As New Drawing.SizeF
-    mystring.FormatFlags = Drawing.StringFormatFlags.MeasureTrailingSpaces
-    TsizF = bmg.MeasureString(wintext, curfont, 999999, mystring)
+    strformat.FormatFlags = Drawing.StringFormatFlags.MeasureTrailingSpaces
+    TsizF = bmg.MeasureString(wintext, curfont, 999999, strformat)
     bmg.FillRectangle(BGBrush, winxpos, winypos, TsizF.Width + 1, TsizF.Height + 1)
     bmg.DrawString(wintext, curfont, BrushText, winxpos, winypos)
     If mAutoUpdate = 1 Then Me.Invalidate()
@@ -919,20 +919,16 @@ Public Class ZeusForm
   ''' Measures the same way as DrawText. CInt rounds half to even, so a width of 12.5 returns 12.
   ''' </summary>
   Public Function GetTextWidth(ByVal ttstr As String) As Integer
-    Dim mystring As New Drawing.StringFormat
-    Dim TsizF As New Drawing.SizeF
-    mystring.FormatFlags = Drawing.StringFormatFlags.MeasureTrailingSpaces
-    TsizF = bmg.MeasureString(ttstr, curfont, 999999, mystring)
-    Return CInt(TsizF.Width)
+    Dim strformat As New Drawing.StringFormat
+    strformat.FormatFlags = Drawing.StringFormatFlags.MeasureTrailingSpaces
+    Return CInt(bmg.MeasureString(ttstr, curfont, 999999, strformat).Width)
   End Function
 
   ''' <summary>
   ''' Measures without MeasureTrailingSpaces, so it may not match the box DrawText erases.
   ''' </summary>
   Public Function GetTextHeight(ByVal ttstr As String) As Integer
-    Dim TsizF As New Drawing.SizeF
-    TsizF = bmg.MeasureString(ttstr, curfont)
-    Return CInt(TsizF.Height)
+    Return CInt(bmg.MeasureString(ttstr, curfont).Height)
   End Function
 
   ''' <summary>

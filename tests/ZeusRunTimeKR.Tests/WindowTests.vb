@@ -82,23 +82,21 @@ Public Class WindowTests
     <Fact>
     Public Sub ButtonClickIsCountedByBothExpressions()
         ClickWhileRunning(Sub() Engine.ZWinForm.ZeusButtonArray(1).PerformClick())
-        Dim text As String = RunProgram({
+        Assert.Equal("1" & vbCrLf & "1" & vbCrLf & "0" & vbCrLf, RunProgram({
             155, 550, 11, 1, 0, 0, 11, 10, 0, 0, 11, 10, 0, 0, 11, 80, 0, 0, 11, 25, 0, 0, 5, 0, 0, 0,  ' button 1 "OK"
             8, 11, 300, 0, 0,                                                                           ' pause 300 ms: the click comes
             23, 44, 5, 11, 1, 0, 0, 11, -1, 0, 0, 0, 35,                                               ' print button 1's count
             23, 44, 47, 0, 35,                                                                          ' print all buttons (and clear)
             23, 44, 47, 0, 35,                                                                          ' print all buttons again
-            0}, {"OK"})                                                                                 ' end
-        Assert.Equal("1" & vbCrLf & "1" & vbCrLf & "0" & vbCrLf, text)
+            0}, {"OK"}))                                                                                ' end
     End Sub
 
     <Fact>
     Public Sub TextBoxTextIsReadBack()
-        Dim text As String = RunProgram({
+        Assert.Equal("typed" & vbCrLf, RunProgram({
             155, 555, 11, 1, 0, 0, 11, 10, 0, 0, 11, 10, 0, 0, 11, 100, 0, 0, 11, 22, 0, 0, 5, 0, 0, 0,  ' text box 1 "typed"
             23, 44, 6, 11, 1, 0, 0, 0, 35,                                                               ' print text box 1's text
-            0}, {"typed"})                                                                               ' end
-        Assert.Equal("typed" & vbCrLf, text)
+            0}, {"typed"}))                                                                              ' end
     End Sub
 
     <Fact>
@@ -137,12 +135,11 @@ Public Class WindowTests
     <Fact>
     Public Sub MenuItemIsShownAndItsClickCounted()
         ClickWhileRunning(Sub() Window.MI3.PerformClick())
-        Dim text As String = RunProgram({
+        Assert.Equal("1" & vbCrLf, RunProgram({
             155, 582, 11, 3, 0, 0, 5, 0, 0, 0,              ' menu item 3 "Third"
             8, 11, 300, 0, 0,                               ' pause 300 ms: the click comes
             23, 44, 33, 11, 3, 0, 0, 11, -1, 0, 0, 0, 35,   ' print menu item 3's count
-            0}, {"Third"})                                  ' end
-        Assert.Equal("1" & vbCrLf, text)
+            0}, {"Third"}))                                 ' end
         OnWindow(Sub()
                      Assert.True(Window.MiYourMenu.Visible)
                      Assert.Same(Window.MiYourMenu, Window.MI3.Parent)
@@ -176,15 +173,14 @@ Public Class WindowTests
 
     <Fact>
     Public Sub BitmapFromAMissingFileIsSkippedWhenDrawn()
-        Dim text As String = RunProgram({
+        Assert.Equal("drawn" & vbCrLf, RunProgram({
             155, 571, 11, 3, 0, 0, 5, 0, 0, 0, 11, 0, 0, 0, 11, 0, 0, 0, 11, 8, 0, 0, 11, 8, 0, 9,  ' load bitmap 3 at 0, 0, 8 x 8
             155, 571, 11, 4, 0, 0, 5, 0, 0, 0, 11, 0, 0, 0, 11, 0, 0, 0, 11, 8, 0, 0, 11, 8, 0, 0,
             11, 0, 0, 0, 11, 0, 0, 0, 11, 8, 0, 0, 11, 8, 0, 9,                                     ' load bitmap 4, source 0, 0, 8 x 8
             155, 572, 11, 3, 0, 0, 11, 5, 0, 0, 11, 5, 0, 0,                                        ' draw bitmap 3 at 5, 5
             155, 572, 11, 4, 0, 0, 11, 5, 0, 0, 11, 5, 0, 0,                                        ' draw bitmap 4 at 5, 5
             23, 5, 1, 0, 35,                                                                        ' print "drawn"
-            0}, {Path.Combine(Path.GetTempPath(), "zeus-no-such-image.bmp"), "drawn"})               ' end
-        Assert.Equal("drawn" & vbCrLf, text)
+            0}, {Path.Combine(Path.GetTempPath(), "zeus-no-such-image.bmp"), "drawn"}))              ' end
     End Sub
 
 End Class
